@@ -1,0 +1,24 @@
+Namespace My.Resources
+
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    resourceMan = New Global.System.Resources.ResourceManager("RenriTec.Resources", GetType(Resources).Assembly)
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        Friend ReadOnly Property Wyslij_pliki_EDI() As System.Drawing.Bitmap
+            Get
+                Return CType(ResourceManager.GetObject("Wyslij_pliki_EDI"), System.Drawing.Bitmap)
+            End Get
+        End Property
+    End Module
+End Namespace
