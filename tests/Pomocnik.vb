@@ -70,8 +70,13 @@ Public Module Pomocnik
     ''' the changes given as name, value pairs (Nothing removes a value).
     ''' </summary>
     Public Sub Ustawienia(ByVal ParamArray Zmiany() As String)
-        Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\PELRIMEX", False)
         Dim Konf As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\PELRIMEX\PelmeRex - PC-Market\Konfiguracja")
+        Dim Grupy As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\PELRIMEX\PelmeRex - PC-Market\Asortymenty")
+        For Each Klucz As RegistryKey In {Konf, Grupy}
+            For Each Nazwa As String In Klucz.GetValueNames
+                Klucz.DeleteValue(Nazwa)
+            Next
+        Next
         Dim Wartosci() As String = {"Serwer", "127.0.0.1,54329", "Baza", "pcmarket", "Driver", "SQLNCLI11", "PolaczeniePCM", "PCMarket",
                                     "User", "kolektor", "Pass", New RenriTec.Szyfrowanie().Encrypt("kolektor"), "Transmisyjny", "Tak",
                                     "Magazyn", "Sklep", "Numer portu Com dla 8400 VCOM", "7", "Katalog", Katalog, "Katalog EDI", KatalogEdi}
@@ -80,7 +85,6 @@ Public Module Pomocnik
                 If Lista(i + 1) Is Nothing Then Konf.DeleteValue(Lista(i), False) Else Konf.SetValue(Lista(i), Lista(i + 1))
             Next
         Next
-        Registry.CurrentUser.CreateSubKey("SOFTWARE\PELRIMEX\PelmeRex - PC-Market\Asortymenty")
         For Each Kat As String In {Katalog, KatalogEdi}
             If Directory.Exists(Kat) Then Directory.Delete(Kat, True)
             Directory.CreateDirectory(Kat)
@@ -193,7 +197,7 @@ Public Class Uzytkownik
             If Okno.GetType.Name = "MessageBoxForm" AndAlso Okno.Visible Then
                 Dim Tresc As String = Pole(Of String)(Okno, "msgbox_text")
                 Dim Pierwszy As Boolean = Obsluzone.Add(Okno)
-                If Pierwszy Then Komunikaty.Add(Tresc)
+                If Pierwszy Then Komunikaty.Add(Tresc.Replace(vbCr, ""))
                 Dim Przyciski() As Button = Pole(Of Button())(Okno, "buttons")
                 Dim Wybor As Button = Przyciski.First(Function(b) b IsNot Nothing)
                 For Each Para In Odpowiedzi

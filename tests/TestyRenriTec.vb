@@ -34,4 +34,57 @@ Public Class TestyRenriTec
                                         End Sub)
                     End Sub)
     End Sub
+
+    Private Shared Function Wyslane() As String()
+        Return Pamieci("produkty.txt")
+    End Function
+
+    <Fact>
+    Public Sub Wyslij_wszystko_wysyla_towary_i_zapisuje_kopie()
+        Ustawienia()
+        Baza(Wiersz(1, "5901234123457", "Woda", 10D, 2300), Wiersz(2, "5901234123458", "Sok", 4D, -1))
+        Wykonaj("UPDATE Towar SET Producent = 1, CKU = 'C7' WHERE TowId = 2")
+        Wykonaj("INSERT INTO Kontrahent VALUES (1, 'Tłocznia')")
+        Wykonaj("INSERT INTO Notatki VALUES (1, 147, '3')")
+        Kolektor("PelmeRex ver.3.52 PJE", "sn.txt", "KOL42")
+        NaWatkuOkna(Sub()
+                        Dim U As New Uzytkownik
+                        ZFormularzem(U, Sub(F) Kliknij(F, "ButWyslijWszystko"))
+                        Assert.Contains("Transmisja zakończona pomyślnie, data bazy danych w kolektorze zaktualizowana." & vbLf & "Liczba towarów dodanych: 2", U.Wszystkie)
+                    End Sub)
+        Dim Rekordy() As String = Wyslane()
+        Assert.Equal(2, Rekordy.Length)
+        Assert.Equal("5901234123457" & "Woda".PadRight(80) & "12.30   5.00    10.000    23% szt.      Id:1    1.000   T2026-12-01 10:00:00" & "".PadRight(25) & "opak.   ", Rekordy(0))
+        Assert.Equal("4.00    ", Rekordy(1).Substring(93, 8))
+        Assert.Equal("zw. ", Rekordy(1).Substring(119, 4))
+        Assert.Equal("C7      ", Rekordy(1).Substring(133, 8))
+        Assert.Equal("Tłocznia", Rekordy(1).Substring(169, 25).Trim)
+        Dim Kopia() As String = File.ReadAllLines(Application.UserAppDataPath & "/Baza KOL42.txt")
+        Assert.Equal(Pamieci("data.txt")(0), Kopia(0))
+        Assert.Equal(Rekordy, Kopia.Skip(1).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub Wyslij_zmiany_wysyla_tylko_zmienione_takze_kody_krotkie_i_wazone()
+        Ustawienia("Kody ważone", "Tak")
+        Baza(Wiersz(1, "200012300000?", "Ser", 10D, 2300), Wiersz(2, "12345678", "Sok", 4D, 800))
+        Kolektor("PelmeRex ver.3.52 PJE", "sn.txt", "KOL42")
+        NaWatkuOkna(Sub()
+                        Dim U As New Uzytkownik
+                        ZFormularzem(U, Sub(F)
+                                            Kliknij(F, "ButWyslijWszystko")
+                                            Kliknij(F, "ButWyslijZmiany")
+                                            Kliknij(F, "ButWyslijZmiany")
+                                            Wykonaj("UPDATE Towar SET CenaDet = 5 WHERE TowId = 2")
+                                            Kliknij(F, "ButWyslijZmiany")
+                                        End Sub)
+                        Assert.Equal(4, U.Komunikaty.Count)
+                        Assert.Contains("Liczba towarów dodanych: 2" & vbLf & "Liczba towarów zaktualizowanych: 0", U.Komunikaty(0))
+                        Assert.Contains("Liczba towarów dodanych: 0" & vbLf & "Liczba towarów zaktualizowanych: 0", U.Komunikaty(1))
+                        Assert.Contains("Liczba towarów dodanych: 0" & vbLf & "Liczba towarów zaktualizowanych: 0", U.Komunikaty(2))
+                        Assert.Contains("Liczba towarów dodanych: 0" & vbLf & "Liczba towarów zaktualizowanych: 1", U.Komunikaty(3))
+                    End Sub)
+        Assert.Equal(3, File.ReadAllLines(Application.UserAppDataPath & "/Baza KOL42.txt").Length)
+        Assert.Equal("5.40    ", Wyslane()(1).Substring(93, 8))
+    End Sub
 End Class

@@ -314,8 +314,8 @@ Partial Public Class FormWeWy
 
                     ' "ADO-DB:" and "ADD-DB:" are both 7 characters, and Substring(7) everywhere
                     ' below relies on that. The offset comparisons assume each field takes exactly
-                    ' its Dlug width. The '?' is removed from the code that is sent, but the table
-                    ' key keeps the code as read.
+                    ' its Dlug width. The '?' is removed from the code that is sent, and the table
+                    ' key is the record's 13-character code field, as the copy readers key it.
                     Dim Rekord As String = IIf(LblIleTowarow.Text = 0, "ADO-DB:", "ADD-DB:") & Txt(KodEAN.Replace("?", ""), DlugKod) & Txt(Nazwa, DlugNazwa) & Num2(CenaDet, DlugCenaDet) & Num2(CenaZak, DlugCenaZak) & Txt(StanTXT, DlugStan) & Txt(VAT, DlugVAT) & Txt(JM.Trim, DlugJM) & Txt(cku.Trim, DlugCKU) & Num3(Przelicznik, DlugPrzelicznik) & Txt(Wysylacurz.Trim, DlugWysylacUrz) & Txt(DataZmiany.Trim, DlugDataZmiany)
                     ' Optional fields go at the end so the offsets used in the comparisons stay
                     ' the same.
@@ -325,11 +325,11 @@ Partial Public Class FormWeWy
                     WierszDoDodaniaDoBazy = True
 
                     'Pobierz rekord
-                    WierszWbazieAktualnie = TableBaza.Rows.Find(KodEAN)
+                    WierszWbazieAktualnie = TableBaza.Rows.Find(Rekord.Substring(7, DlugKod))
 
                     If WierszWbazieAktualnie Is Nothing Then
                         'Towaru nie ma w bazie, trzeba będzie dodać
-                        TableBaza.Rows.Add(KodEAN, Rekord.Substring(7))
+                        TableBaza.Rows.Add(Rekord.Substring(7, DlugKod), Rekord.Substring(7))
                     Else
 
                         ' This choice decides which fields must differ for a known code to be sent

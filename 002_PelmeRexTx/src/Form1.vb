@@ -565,12 +565,12 @@ Public Class Form1
                         If ProducentWbazie Then CalyRekord += Txt(ProducTow, DlugProducent)
                         If JM2Wbazie Then CalyRekord += Txt(JmTow, DlugJM2)
                         Wysłano = True
-                        ' Copy rows are keyed by code. A code not yet in the copy is added and
-                        ' always sent.
-                        Las = TabelaKopiiBazy.Rows.Find(EANTow)
+                        ' Copy rows are keyed by the record's 13-character code field, as the copy
+                        ' readers key them. A code not yet in the copy is added and always sent.
+                        Las = TabelaKopiiBazy.Rows.Find(CalyRekord.Substring(7, DlugKod))
                         'Sprawdzenie zmian w towarze
                         If Las Is Nothing Then
-                            TabelaKopiiBazy.Rows.Add(EANTow, CalyRekord.Substring(7))
+                            TabelaKopiiBazy.Rows.Add(CalyRekord.Substring(7, DlugKod), CalyRekord.Substring(7))
                         Else
                             ' Whole records are compared, so any change in any field, stock
                             ' included, sends the item again.
