@@ -16,6 +16,8 @@ Public Module Pomocnik
     Public ReadOnly Pamiec As String = Praca & "/kolektor"
     Public ReadOnly Katalog As String = Praca & "/dokumenty/"
     Public ReadOnly KatalogEdi As String = Praca & "/edi/"
+    ''' <summary>The key as the programs write it, so that Mono's registry serves one cached copy.</summary>
+    Const Klucz As String = "SOFTWARE\\PELRIMEX\\PelmeRex - PC-Market\\"
     Const Wszystkie As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
 
     Public Function Repo() As String
@@ -47,16 +49,21 @@ Public Module Pomocnik
     ''' (name, content) written there first.
     ''' </summary>
     Public Sub Kolektor(ByVal Program As String, ByVal ParamArray Pliki() As String)
-        If Directory.Exists(Pamiec) Then Directory.Delete(Pamiec, True)
-        Directory.CreateDirectory(Pamiec)
+        Dim Pliki0 As String = Path.Combine(Praca, "pliki")
+        If Directory.Exists(Pliki0) Then Directory.Delete(Pliki0, True)
+        Directory.CreateDirectory(Pliki0)
         For i As Integer = 0 To Pliki.Length - 1 Step 2
-            File.WriteAllText(Path.Combine(Pamiec, Pliki(i)), Pliki(i + 1))
+            File.WriteAllText(Path.Combine(Pliki0, Pliki(i)), Pliki(i + 1))
         Next
-        Dim Start As Process = Process.Start(New ProcessStartInfo("bash", Repo() & "/stubs/Kolektor/start.sh " & Praca & " 7 " & Pamiec & " '" & Program & "'") With {.UseShellExecute = False})
-        Start.WaitForExit()
+        Process.Start(New ProcessStartInfo("bash", Repo() & "/stubs/Kolektor/start.sh " & Praca & " 7 " & Pamiec & " """ & Program & """ 16000000 " & Pliki0) With {.UseShellExecute = False}).WaitForExit()
         Directory.SetCurrentDirectory(Praca)
         Thread.Sleep(700)
     End Sub
+
+    ''' <summary>The product the collector stand-in holds under a code.</summary>
+    Public Function Produkt(ByVal Kod As String) As String
+        Return Pamieci("produkty.txt").Single(Function(r) r.StartsWith(Kod.PadRight(13)))
+    End Function
 
     ''' <summary>A file of the collector stand-in's memory, as lines.</summary>
     Public Function Pamieci(ByVal Nazwa As String) As String()
@@ -70,11 +77,11 @@ Public Module Pomocnik
     ''' the changes given as name, value pairs (Nothing removes a value).
     ''' </summary>
     Public Sub Ustawienia(ByVal ParamArray Zmiany() As String)
-        Dim Konf As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\PELRIMEX\PelmeRex - PC-Market\Konfiguracja")
-        Dim Grupy As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\PELRIMEX\PelmeRex - PC-Market\Asortymenty")
-        For Each Klucz As RegistryKey In {Konf, Grupy}
-            For Each Nazwa As String In Klucz.GetValueNames
-                Klucz.DeleteValue(Nazwa)
+        Dim Konf As RegistryKey = Registry.CurrentUser.CreateSubKey(Klucz & "Konfiguracja")
+        Dim Grupy As RegistryKey = Registry.CurrentUser.CreateSubKey(Klucz & "Asortymenty")
+        For Each K As RegistryKey In {Konf, Grupy}
+            For Each Nazwa As String In K.GetValueNames
+                K.DeleteValue(Nazwa)
             Next
         Next
         Dim Wartosci() As String = {"Serwer", "127.0.0.1,54329", "Baza", "pcmarket", "Driver", "SQLNCLI11", "PolaczeniePCM", "PCMarket",
@@ -95,7 +102,7 @@ Public Module Pomocnik
     End Sub
 
     Public Sub Zaznacz(ByVal Grupa As String)
-        Registry.CurrentUser.CreateSubKey("SOFTWARE\PELRIMEX\PelmeRex - PC-Market\Asortymenty").SetValue(Grupa, "True")
+        Registry.CurrentUser.CreateSubKey(Klucz & "Asortymenty").SetValue(Grupa, "True")
     End Sub
 
     ''' <summary>

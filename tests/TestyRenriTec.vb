@@ -35,8 +35,8 @@ Public Class TestyRenriTec
                     End Sub)
     End Sub
 
-    Private Shared Function Wyslane() As String()
-        Return Pamieci("produkty.txt")
+    Private Shared Function Podsumowanie(ByVal Dodane As Integer, ByVal Zaktualizowane As Integer) As String
+        Return "Transmisja zakończona pomyślnie, data bazy danych w kolektorze zaktualizowana." & vbLf & "Liczba towarów dodanych: " & Dodane & vbLf & "Liczba towarów zaktualizowanych: " & Zaktualizowane
     End Function
 
     <Fact>
@@ -50,18 +50,18 @@ Public Class TestyRenriTec
         NaWatkuOkna(Sub()
                         Dim U As New Uzytkownik
                         ZFormularzem(U, Sub(F) Kliknij(F, "ButWyslijWszystko"))
-                        Assert.Contains("Transmisja zakończona pomyślnie, data bazy danych w kolektorze zaktualizowana." & vbLf & "Liczba towarów dodanych: 2", U.Wszystkie)
+                        Assert.Equal(Podsumowanie(2, 0), U.Wszystkie)
                     End Sub)
-        Dim Rekordy() As String = Wyslane()
-        Assert.Equal(2, Rekordy.Length)
-        Assert.Equal("5901234123457" & "Woda".PadRight(80) & "12.30   5.00    10.000    23% szt.      Id:1    1.000   T2026-12-01 10:00:00" & "".PadRight(25) & "opak.   ", Rekordy(0))
-        Assert.Equal("4.00    ", Rekordy(1).Substring(93, 8))
-        Assert.Equal("zw. ", Rekordy(1).Substring(119, 4))
-        Assert.Equal("C7      ", Rekordy(1).Substring(133, 8))
-        Assert.Equal("Tłocznia", Rekordy(1).Substring(169, 25).Trim)
+        Assert.Equal(2, Pamieci("produkty.txt").Length)
+        Assert.Equal("5901234123457" & "Woda".PadRight(80) & "12.30   5.00    10.000    23% szt.      Id:1    1.000   T2026-12-01 10:00:00" & "".PadRight(25) & "opak.   ", Produkt("5901234123457"))
+        Dim Sok As String = Produkt("5901234123458")
+        Assert.Equal("4.00    ", Sok.Substring(93, 8))
+        Assert.Equal("zw. ", Sok.Substring(119, 4))
+        Assert.Equal("C7      ", Sok.Substring(133, 8))
+        Assert.Equal("Tłocznia", Sok.Substring(169, 25).Trim)
         Dim Kopia() As String = File.ReadAllLines(Application.UserAppDataPath & "/Baza KOL42.txt")
         Assert.Equal(Pamieci("data.txt")(0), Kopia(0))
-        Assert.Equal(Rekordy, Kopia.Skip(1).ToArray)
+        Assert.Equal(Pamieci("produkty.txt").OrderBy(Function(r) r), Kopia.Skip(1).OrderBy(Function(r) r))
     End Sub
 
     <Fact>
@@ -79,12 +79,12 @@ Public Class TestyRenriTec
                                             Kliknij(F, "ButWyslijZmiany")
                                         End Sub)
                         Assert.Equal(4, U.Komunikaty.Count)
-                        Assert.Contains("Liczba towarów dodanych: 2" & vbLf & "Liczba towarów zaktualizowanych: 0", U.Komunikaty(0))
-                        Assert.Contains("Liczba towarów dodanych: 0" & vbLf & "Liczba towarów zaktualizowanych: 0", U.Komunikaty(1))
-                        Assert.Contains("Liczba towarów dodanych: 0" & vbLf & "Liczba towarów zaktualizowanych: 0", U.Komunikaty(2))
-                        Assert.Contains("Liczba towarów dodanych: 0" & vbLf & "Liczba towarów zaktualizowanych: 1", U.Komunikaty(3))
+                        Assert.Equal(Podsumowanie(2, 0), U.Komunikaty(0))
+                        Assert.Equal(Podsumowanie(0, 0), U.Komunikaty(1))
+                        Assert.Equal(Podsumowanie(0, 0), U.Komunikaty(2))
+                        Assert.Equal(Podsumowanie(0, 1), U.Komunikaty(3))
                     End Sub)
         Assert.Equal(3, File.ReadAllLines(Application.UserAppDataPath & "/Baza KOL42.txt").Length)
-        Assert.Equal("5.40    ", Wyslane()(1).Substring(93, 8))
+        Assert.Equal("5.40    ", Produkt("12345678").Substring(93, 8))
     End Sub
 End Class

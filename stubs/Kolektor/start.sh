@@ -3,15 +3,18 @@
 # COM<port> in the folder given first (the programs' working folder) and runs Kolektor.exe on the
 # far end, with its memory in the folder given third. Also builds pty_modem.so, which the
 # programs' Mono needs in LD_PRELOAD to open the link.
-# usage: start.sh WORKING_FOLDER PORT_NUMBER MEMORY_FOLDER [PROGRAM_TEXT [MEMORY_BYTES]]
+# usage: start.sh WORKING_FOLDER PORT_NUMBER MEMORY_FOLDER [PROGRAM_TEXT [MEMORY_BYTES [FOLDER]]]
+# (with a sixth argument the files of that folder replace its memory)
 set -e
 TU=$(cd "$(dirname "$0")" && pwd)
 mkdir -p "$TU/bin" "$1" "$3"
 [ -f "$TU/bin/pty_modem.so" ] || gcc -shared -fPIC -O2 -o "$TU/bin/pty_modem.so" "$TU/pty_modem.c" -ldl
 dotnet build -v q "$TU/Kolektor.vbproj" >/dev/null
 LINK="$(cd "$1" && pwd)/COM$2"
-pkill -f "link=$LINK," 2>/dev/null || true
+MEM=$(cd "$3" && pwd)
+while pkill -f "link=$LINK |Kolektor.exe $MEM\$" 2>/dev/null; do sleep 0.2; done
+[ -z "$6" ] || { find "$MEM" -mindepth 1 -delete; cp -r "$6"/. "$MEM"; }
 rm -f "$LINK"
 KOLEKTOR_PROGRAM="$4" KOLEKTOR_PAMIEC="$5" setsid socat pty,raw,echo=0,link="$LINK" \
-  "EXEC:mono $TU/bin/Debug/net48/Kolektor.exe $(cd "$3" && pwd),pty,raw,echo=0" </dev/null >/dev/null 2>&1 &
+  "EXEC:mono $TU/bin/Debug/net48/Kolektor.exe $MEM,pty,raw,echo=0" </dev/null >/dev/null 2>&1 &
 for i in $(seq 50); do [ -e "$LINK" ] && break; sleep 0.1; done
