@@ -17,7 +17,7 @@ Public Module Pomocnik
     Public ReadOnly Katalog As String = Praca & "/dokumenty/"
     Public ReadOnly KatalogEdi As String = Praca & "/edi/"
     ''' <summary>The key as the programs write it, so that Mono's registry serves one cached copy.</summary>
-    Const Klucz As String = "SOFTWARE\\PELRIMEX\\PelmeRex - PC-Market\\"
+    Public Const Klucz As String = "SOFTWARE\\PELRIMEX\\PelmeRex - PC-Market\\"
     Const Wszystkie As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
 
     Public Function Repo() As String
@@ -101,6 +101,10 @@ Public Module Pomocnik
         Next
     End Sub
 
+    Public Function Rejestr(ByVal Podklucz As String) As RegistryKey
+        Return Registry.CurrentUser.CreateSubKey(Klucz & Podklucz)
+    End Function
+
     Public Sub Zaznacz(ByVal Grupa As String)
         Registry.CurrentUser.CreateSubKey(Klucz & "Asortymenty").SetValue(Grupa, "True")
     End Sub
@@ -176,7 +180,7 @@ End Module
 ''' <summary>
 ''' The user at the screen: answers every message box while the form's code waits on it, with
 ''' the answer given for a text it contains, else with its first button (OK or Yes), and picks
-''' the files given in the file dialog. It keeps the texts of the boxes it saw.
+''' the files given (as a String() in place of an answer) in the file dialog. It keeps the texts of the boxes it saw.
 ''' </summary>
 Public Class Uzytkownik
     Implements IDisposable
@@ -188,7 +192,11 @@ Public Class Uzytkownik
 
     Public Sub New(ByVal ParamArray TekstIOdpowiedz() As Object)
         For i As Integer = 0 To TekstIOdpowiedz.Length - 1 Step 2
-            Odpowiedzi(CStr(TekstIOdpowiedz(i))) = CType(TekstIOdpowiedz(i + 1), DialogResult)
+            If TypeOf TekstIOdpowiedz(i + 1) Is String() Then
+                Pliki = CType(TekstIOdpowiedz(i + 1), String())
+            Else
+                Odpowiedzi(CStr(TekstIOdpowiedz(i))) = CType(TekstIOdpowiedz(i + 1), DialogResult)
+            End If
         Next
         Zegar.Start()
     End Sub
@@ -200,7 +208,7 @@ Public Class Uzytkownik
     End Property
 
     Private Sub Zegar_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Zegar.Tick
-        For Each Okno As Form In Application.OpenForms.Cast(Of Form).ToList
+        For Each Okno As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) Not o.InvokeRequired).ToList
             If Okno.GetType.Name = "MessageBoxForm" AndAlso Okno.Visible Then
                 Dim Tresc As String = Pole(Of String)(Okno, "msgbox_text")
                 Dim Pierwszy As Boolean = Obsluzone.Add(Okno)
@@ -208,9 +216,9 @@ Public Class Uzytkownik
                 Dim Przyciski() As Button = Pole(Of Button())(Okno, "buttons")
                 Dim Wybor As Button = Przyciski.First(Function(b) b IsNot Nothing)
                 For Each Para In Odpowiedzi
-                    If Tresc.Contains(Para.Key) Then Wybor = Przyciski.First(Function(b) b IsNot Nothing AndAlso b.DialogResult = Para.Value)
+                    If Tresc.Contains(Para.Key) Then Wybor = Przyciski.First(Function(b) b IsNot Nothing AndAlso b.Text = Para.Value.ToString)
                 Next
-                If Pierwszy Then Wybor.PerformClick() Else Okno.DialogResult = Wybor.DialogResult
+                If Pierwszy Then Wybor.PerformClick() Else Okno.DialogResult = CType([Enum].Parse(GetType(DialogResult), Wybor.Text), DialogResult)
             ElseIf Okno.GetType.Name = "DialogForm" AndAlso Okno.Visible Then
                 Dim Dialog As Object = Pole(Of Object)(Okno, "owner")
                 If Pliki Is Nothing Then

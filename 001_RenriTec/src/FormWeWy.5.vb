@@ -473,6 +473,7 @@ OdblokujButony:
                 ' and their quantity is not added.
                 If Kod.Length > 13 Then
                     ZaDlugieKody.AppendLine(Kod & ", ilość: " & Ilosc)
+                    Exit For
                 Else
                     Dim Dodano As Boolean = False
                     ' A repeated code adds to the existing position instead of making a new one.
