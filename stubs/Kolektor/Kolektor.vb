@@ -18,6 +18,7 @@ Module Kolektor
     Dim Pamiec As Long = 16000000
     ReadOnly Produkty As New Dictionary(Of String, String)
     ReadOnly Kolejnosc As New List(Of String)
+    Dim BajtyProduktow As Long = 0
     Dim Zmienione As Boolean = False
     ReadOnly Zamek As New Object
     Dim Wyjscie As Stream
@@ -84,13 +85,14 @@ Module Kolektor
     Function Zapamietaj(ByVal Rekord As String) As Boolean
         Dim Kod As String = Rekord.Substring(0, 13)
         Dim Nowy As Boolean = Not Produkty.ContainsKey(Kod)
-        If Nowy Then Kolejnosc.Add(Kod)
+        If Nowy Then Kolejnosc.Add(Kod) Else BajtyProduktow -= Produkty(Kod).Length + 17
         Produkty(Kod) = Rekord
+        BajtyProduktow += Rekord.Length + 17
         Return Nowy
     End Function
 
     Function Zajete() As Long
-        Return Produkty.Values.Sum(Function(r) CLng(r.Length + 17)) + Linie("dokumenty.txt").Sum(Function(l) CLng(l.Length)) + Linie("edi.txt").Sum(Function(l) CLng(l.Length))
+        Return BajtyProduktow + Linie("dokumenty.txt").Sum(Function(l) CLng(l.Length)) + Linie("edi.txt").Sum(Function(l) CLng(l.Length))
     End Function
 
     Function Zegar() As Date
@@ -135,6 +137,7 @@ Module Kolektor
             Case "CLEAR-DB"
                 Produkty.Clear()
                 Kolejnosc.Clear()
+                BajtyProduktow = 0
                 ZapiszProdukty()
                 Wyslij("OK-CLEAR-DB")
             Case "DATE-DB"

@@ -8,8 +8,8 @@
 set -e
 TU=$(cd "$(dirname "$0")" && pwd)
 mkdir -p "$TU/bin" "$1" "$3"
-[ -f "$TU/bin/pty_modem.so" ] || gcc -shared -fPIC -O2 -o "$TU/bin/pty_modem.so" "$TU/pty_modem.c" -ldl
-dotnet build -v q "$TU/Kolektor.vbproj" >/dev/null
+[ "$TU/bin/pty_modem.so" -nt "$TU/pty_modem.c" ] || gcc -shared -fPIC -O2 -o "$TU/bin/pty_modem.so" "$TU/pty_modem.c" -ldl
+[ "$TU/bin/Debug/net48/Kolektor.exe" -nt "$TU/Kolektor.vb" ] || dotnet build -v q "$TU/Kolektor.vbproj" >/dev/null
 LINK="$(cd "$1" && pwd)/COM$2"
 MEM=$(cd "$3" && pwd)
 while pkill -f "link=$LINK |Kolektor.exe $MEM\$" 2>/dev/null; do sleep 0.2; done
