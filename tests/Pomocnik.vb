@@ -77,8 +77,8 @@ Public Module Pomocnik
     ''' the changes given as name, value pairs (Nothing removes a value).
     ''' </summary>
     Public Sub Ustawienia(ByVal ParamArray Zmiany() As String)
-        Dim Konf As RegistryKey = Registry.CurrentUser.CreateSubKey(Klucz & "Konfiguracja")
-        Dim Grupy As RegistryKey = Registry.CurrentUser.CreateSubKey(Klucz & "Asortymenty")
+        Dim Konf As RegistryKey = Rejestr("Konfiguracja")
+        Dim Grupy As RegistryKey = Rejestr("Asortymenty")
         For Each K As RegistryKey In {Konf, Grupy}
             For Each Nazwa As String In K.GetValueNames
                 K.DeleteValue(Nazwa)
@@ -106,7 +106,7 @@ Public Module Pomocnik
     End Function
 
     Public Sub Zaznacz(ByVal Grupa As String)
-        Registry.CurrentUser.CreateSubKey(Klucz & "Asortymenty").SetValue(Grupa, "True")
+        Rejestr("Asortymenty").SetValue(Grupa, "True")
     End Sub
 
     ''' <summary>
