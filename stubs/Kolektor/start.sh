@@ -15,7 +15,7 @@ mkdir -p "$TU/bin" "$1" "$3"
 LINK="$(cd "$1" && pwd)/COM$2"
 MEM=$(cd "$3" && pwd)
 PID=$(cat "$MEM/socat.pid" 2>/dev/null || true)
-if [ -n "$PID" ] && grep -qaF "link=$LINK" "/proc/$PID/cmdline" 2>/dev/null; then
+if [ -n "$PID" ] && grep -qaF "Kolektor.exe $MEM," "/proc/$PID/cmdline" 2>/dev/null; then
   kill "$PID"
   while ps -s "$PID" -o stat= | grep -qv Z; do sleep 0.2; done
 fi
