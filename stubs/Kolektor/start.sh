@@ -5,8 +5,8 @@
 # programs' Mono needs in LD_PRELOAD to open the link.
 # usage: start.sh WORKING_FOLDER PORT_NUMBER MEMORY_FOLDER [PROGRAM_TEXT [MEMORY_BYTES [FOLDER]]]
 # (with a sixth argument the files of that folder replace its memory). The pid of socat goes into
-# MEMORY_FOLDER/socat.pid: a new start for the same folder ends that process alone (Kolektor.exe,
-# its child, ends with it), and so can a script that is done with the collector.
+# MEMORY_FOLDER/socat.pid: a new start for the same folder ends that process alone (stop.sh), and
+# so can a script that is done with the collector.
 set -e
 TU=$(cd "$(dirname "$0")" && pwd)
 mkdir -p "$TU/bin" "$1" "$3"
@@ -14,11 +14,7 @@ mkdir -p "$TU/bin" "$1" "$3"
 [ "$TU/bin/Debug/net48/Kolektor.exe" -nt "$TU/Kolektor.vb" ] || dotnet build -v q "$TU/Kolektor.vbproj" >/dev/null
 LINK="$(cd "$1" && pwd)/COM$2"
 MEM=$(cd "$3" && pwd)
-PID=$(cat "$MEM/socat.pid" 2>/dev/null || true)
-if [ -n "$PID" ] && grep -qaF "Kolektor.exe $MEM," "/proc/$PID/cmdline" 2>/dev/null; then
-  kill "$PID"
-  while ps -s "$PID" -o stat= | grep -qv Z; do sleep 0.2; done
-fi
+"$TU/stop.sh" "$MEM"
 [ -z "$6" ] || { find "$MEM" -mindepth 1 -delete; cp -r "$6"/. "$MEM"; }
 rm -f "$LINK"
 KOLEKTOR_PROGRAM="$4" KOLEKTOR_PAMIEC="$5" setsid socat pty,raw,echo=0,link="$LINK" \
