@@ -49,13 +49,18 @@ Public Module Pomocnik
     ''' (name, content) written there first.
     ''' </summary>
     Public Sub Kolektor(ByVal Program As String, ByVal ParamArray Pliki() As String)
+        Kolektor(Program, 16000000, Pliki)
+    End Sub
+
+    ''' <summary>The same, with a memory of the bytes given.</summary>
+    Public Sub Kolektor(ByVal Program As String, ByVal Bajty As Long, ByVal ParamArray Pliki() As String)
         Dim Pliki0 As String = Path.Combine(Praca, "pliki")
         If Directory.Exists(Pliki0) Then Directory.Delete(Pliki0, True)
         Directory.CreateDirectory(Pliki0)
         For i As Integer = 0 To Pliki.Length - 1 Step 2
             File.WriteAllText(Path.Combine(Pliki0, Pliki(i)), Pliki(i + 1))
         Next
-        Process.Start(New ProcessStartInfo("bash", Repo() & "/stubs/Kolektor/start.sh " & Praca & " 7 " & Pamiec & " """ & Program & """ 16000000 " & Pliki0) With {.UseShellExecute = False}).WaitForExit()
+        Process.Start(New ProcessStartInfo("bash", Repo() & "/stubs/Kolektor/start.sh " & Praca & " 7 " & Pamiec & " """ & Program & """ " & Bajty & " " & Pliki0) With {.UseShellExecute = False}).WaitForExit()
         Directory.SetCurrentDirectory(Praca)
         Thread.Sleep(700)
     End Sub

@@ -143,6 +143,19 @@ Public Class TestyRenriTec
         Assert.Equal("Tłocznia", Sok.Substring(169, 25).Trim)
         Assert.Equal(Pamieci("data.txt")(0), Kopia()(0))
         Assert.Equal(Pamieci("produkty.txt").OrderBy(Function(r) r), Kopia().Skip(1).OrderBy(Function(r) r))
+        ' A record the full collector refuses stops the run, and no copy holds it.
+        Kolektor("PelmeRex ver.3.52 PJE", 300, "sn.txt", "KOL42")
+        File.Delete(Application.UserAppDataPath & "/Baza KOL42.txt")
+        Assert.Equal({"Bład zapisu danych w pamięci kolektora" & vbLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze"}, Okno(Sub(F) Kliknij(F, "ButWyslijWszystko")).Komunikaty)
+        Assert.Single(Pamieci("produkty.txt"))
+        Assert.False(File.Exists(Application.UserAppDataPath & "/Baza KOL42.txt"))
+        ' A failure on the way is reported, and the buttons work again.
+        Wykonaj("UPDATE Towar SET CenaEw = NULL")
+        Dim U2 = Okno(Sub(F)
+                          Kliknij(F, "ButWyslijWszystko")
+                          Assert.True(Pole(Of Panel)(F, "PanelGora").Enabled)
+                      End Sub, "usunąć z kolektora", DialogResult.No)
+        Assert.StartsWith("Wystąpił błąd podczas wysyłania danych z bazy do kolektora", U2.Komunikaty.Last)
     End Sub
 
     <Fact>
@@ -297,6 +310,11 @@ Public Class TestyRenriTec
         Assert.Equal("5901234123457,1" & vbCrLf, File.ReadAllText(Katalog & "nowe/PZ PZ-7 2026-12-11.txt"))
         Assert.Equal("5901234123457" & vbTab & "Woda" & vbTab & "12.30" & vbTab & "2" & vbCrLf, File.ReadAllText(Katalog & "wydruki/Fetykiety.txt"))
         Assert.Empty(Pamieci("dokumenty.txt"))
+        Kolektor("Inwentaryzator ver.3.52 PJE")
+        Okno(Sub(F)
+                 Kliknij(F, "ButOdbierz")
+                 Assert.True(Pole(Of Panel)(F, "PanelGora").Enabled)
+             End Sub)
     End Sub
 
     <Fact>
@@ -349,6 +367,10 @@ Public Class TestyRenriTec
         Assert.Equal({"Wysłanie plików EDI zakończone pomyślnie"}, U.Komunikaty)
         Assert.Equal({"ADD-TRA-EX3:001  21234567890   2026-12-10FV/1/2026           " & "Hurtownia Łódź".PadRight(40),
                       "ADD-DB-EX4:0015901234123457" & "2       B", "ADD-DB-EX4:00112345678     " & "1.5     B"}, Pamieci("edi.txt"))
+        ' A position the full collector refuses is reported, and the send is not called successful.
+        Kolektor("PelmeRex ver.3.52 PJE", 120)
+        U = Okno(Sub(F) Kliknij(F, "ButWyslijEdi"), "pliki", {KatalogEdi & "faktura.txt"})
+        Assert.Equal({"Bład zapisu danych w pamięci kolektora" & vbLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze"}, U.Komunikaty)
     End Sub
 
     <Fact>

@@ -20,6 +20,7 @@ Public Class TestyZasad
                         Assert.Equal("12345678", F.Num2(12345678.9D, 8))
                         Assert.Equal("2.500   ", F.Num3(2.5D, 8))
                         Assert.Equal("4", F.NumA(4D))
+                        Assert.Equal("1234.5", F.NumA(1234.5D))
                         Assert.Equal("2.75    ", F.NumA(2.75D, 8))
                         Dim F1 As New PelmeRexTx.Form1
                         Assert.Equal("12.50   ", F1.Num(12.5D, 8))

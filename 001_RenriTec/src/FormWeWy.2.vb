@@ -148,7 +148,7 @@ Partial Public Class FormWeWy
                 ' failing.
                 nazwaGrupy = Trim(rs.Fields("Nazwa").Value & " ")
                 ' The checked state is the stored "True"/"False" under Asortymenty. A value CBool
-                ' cannot read ends the whole load through the empty Catch, leaving both lists
+                ' cannot read ends the whole load in the Catch, which reports it; both lists stay
                 ' partly filled.
                 Me.CheckedListaGrup.Items.Add(nazwaGrupy, CBool(OdczytParam("Asortymenty", nazwaGrupy, "False")))
                 rs.MoveNext()
@@ -170,7 +170,8 @@ Partial Public Class FormWeWy
             End Try
             Polacz.Close()
         Catch ex As Exception
-
+            MessageBox.Show("Wystąpił błąd podczas odczytu grup towarów i magazynów" & vbCrLf & _
+                            "(" & ex.Message & ")", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -287,10 +288,10 @@ Partial Public Class FormWeWy
     'Funkcje
     Public Function NumA(ByVal Liczba As Decimal) As String
         Dim i As Integer = 0
-        NumA = Liczba.ToString("N" & CStr(i))
+        NumA = Liczba.ToString("F" & CStr(i))
         Do While Liczba <> CDec(NumA)
             i += 1
-            NumA = Liczba.ToString("N" & CStr(i))
+            NumA = Liczba.ToString("F" & CStr(i))
         Loop
         NumA = NumA.Replace(",", ".")
     End Function

@@ -34,8 +34,8 @@ Partial Public Class FormWeWy
             Exit Sub
         End Try
 
-        ' Jumps to the cleanup call at the end of the method; the connection is already open at
-        ' this point.
+        ' Jumps to the cleanup at the end of the method, which also closes the connection opened
+        ' above.
         If Not StatusKolektora() Then GoTo Pozamykaj
 
         LblRodzajTransm.Text = "Przygotowanie danych do wysłania"
@@ -160,7 +160,7 @@ Partial Public Class FormWeWy
                 End If
             End If
 
-            If RadioTowZGrup.Checked And CheckedListaGrup.Items.Count > 0 Then
+            If RadioTowZGrup.Checked And CheckedListaGrup.CheckedItems.Count > 0 Then
                 Dim Sep As String = " Nazwa = "
                 Joiny &= " AND T.AsId IN ( SELECT AsId FROM Asort WITH (NOLOCK) WHERE "
                 For Each item In CheckedListaGrup.CheckedItems
@@ -214,8 +214,7 @@ Partial Public Class FormWeWy
 
             If SprawdzIlosc(ILE) Then
                 If MessageBox.Show("Wybrana konfiguracja może doprowadzić do przepełnienia pamięci kolektora." & vbCrLf & "Czy chcesz kontynuować", "Uwaga", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = System.Windows.Forms.DialogResult.No Then
-                    Pozamykaj()
-                    Exit Sub
+                    GoTo Pozamykaj
                 End If
             End If
 
@@ -258,8 +257,7 @@ Partial Public Class FormWeWy
 
             If Rs.EOF Then
                 MessageBox.Show("Brak danych do wysłania", "Informacja", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                Pozamykaj()
-                Exit Sub
+                GoTo Pozamykaj
             End If
 
             Dim rekordTablicyWyslanych As Integer = 0
@@ -273,6 +271,7 @@ Partial Public Class FormWeWy
                 End If
             Catch ex As Exception
                 MessageBox.Show("Błąd otwarcia portu" & vbCrLf & ex.Message, "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                GoTo Pozamykaj
             End Try
 
             'Petla glowna programu
@@ -281,6 +280,7 @@ Partial Public Class FormWeWy
             Dim WierszWbazieAktualnie As DataRow = Nothing
             Dim WierszDoDodaniaDoBazy As Boolean = True
             Dim CzyWyslanoRekord As Boolean = False
+            Dim BrakPotwierdzenia As Boolean = False
 
             While Rs.EOF = False And Przerwij = False
 
@@ -316,7 +316,7 @@ Partial Public Class FormWeWy
                     ' below relies on that. The offset comparisons assume each field takes exactly
                     ' its Dlug width. The '?' is removed from the code that is sent, and the table
                     ' key is the record's 13-character code field, as the copy readers key it.
-                    Dim Rekord As String = IIf(LblIleTowarow.Text = 0, "ADO-DB:", "ADD-DB:") & Txt(KodEAN.Replace("?", ""), DlugKod) & Txt(Nazwa, DlugNazwa) & Num2(CenaDet, DlugCenaDet) & Num2(CenaZak, DlugCenaZak) & Txt(StanTXT, DlugStan) & Txt(VAT, DlugVAT) & Txt(JM.Trim, DlugJM) & Txt(cku.Trim, DlugCKU) & Num3(Przelicznik, DlugPrzelicznik) & Txt(Wysylacurz.Trim, DlugWysylacUrz) & Txt(DataZmiany.Trim, DlugDataZmiany)
+                    Dim Rekord As String = IIf(LblIleTowarow.Text = "0", "ADO-DB:", "ADD-DB:") & Txt(KodEAN.Replace("?", ""), DlugKod) & Txt(Nazwa, DlugNazwa) & Num2(CenaDet, DlugCenaDet) & Num2(CenaZak, DlugCenaZak) & Txt(StanTXT, DlugStan) & Txt(VAT, DlugVAT) & Txt(JM.Trim, DlugJM) & Txt(cku.Trim, DlugCKU) & Num3(Przelicznik, DlugPrzelicznik) & Txt(Wysylacurz.Trim, DlugWysylacUrz) & Txt(DataZmiany.Trim, DlugDataZmiany)
                     ' Optional fields go at the end so the offsets used in the comparisons stay
                     ' the same.
                     If ProducentWbazie Then Rekord &= Txt(Producent, DlugProducent)
@@ -412,7 +412,7 @@ Partial Public Class FormWeWy
 
                             ElseIf STATUS.IndexOf("ERR-UPD-DB") >= 0 Then
                                 PotwierdzenieDodaniaPowtorzenia = True
-                                MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                                MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                 Przerwij = True
                                 Exit While
 
@@ -432,6 +432,7 @@ Partial Public Class FormWeWy
                         ' next check.
                         If SSSsend > 0 Then
                             If PotwierdzenieDodaniaPowtorzenia = False Then
+                                BrakPotwierdzenia = True
                                 If MessageBox.Show("Utracono połączenie z kolektorem" & vbCrLf & "Czy kontynułować wysyłanie towarów " & RRR & " / " & ddd & " / " & STATUS, "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
                                     Przerwij = True
                                 End If
@@ -478,7 +479,7 @@ Partial Public Class FormWeWy
 
                     ElseIf STATUS.IndexOf("ERR-UPD-DB") >= 0 Then
                         PotwierdzenieDodaniaPowtorzenia = True
-                        MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
+                        MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Przerwij = True
                         Exit While
 
@@ -495,6 +496,7 @@ Partial Public Class FormWeWy
 
                 If SSSsend > 0 Then
                     If PotwierdzenieDodaniaPowtorzenia = False Then
+                        BrakPotwierdzenia = True
                         If MessageBox.Show("Utracono połączenie z kolektorem" & vbCrLf & "Czy kontynułować wysyłanie towarów", "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
                             Przerwij = True
                         End If
@@ -504,7 +506,10 @@ Partial Public Class FormWeWy
             End If
 
             'Zapis zaktualizowanej zawartość bazy kolektora
-            ZapiszBazeDoPliku(TableBaza, DataCzasSerwera)
+            ' TableBaza takes each record before the collector confirms it, so it is saved only
+            ' when every record was confirmed and the run went on to DATE-DB. Otherwise the copy
+            ' already on disk stays, and its date tells the next run whether to trust it.
+            If Przerwij = False And BrakPotwierdzenia = False Then ZapiszBazeDoPliku(TableBaza, DataCzasSerwera)
 
 
             Me.BringToFront()
@@ -640,10 +645,14 @@ Partial Public Class FormWeWy
 
         Catch ex As Exception
             MessageBox.Show("Wystąpił błąd podczas wysyłania danych z bazy do kolektora" & vbCrLf & "(" & ex.Message & ")", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Exit Sub
+            GoTo Pozamykaj
         End Try
 
 Pozamykaj:
+        Try
+            Conn.Close()
+        Catch ex As Exception
+        End Try
         Pozamykaj()
 
     End Sub

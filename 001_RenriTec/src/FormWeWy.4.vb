@@ -48,7 +48,7 @@ Partial Public Class FormWeWy
                         TabelaKopiiBazy.Rows.Add(OdczytWiersz.Substring(7, 13), OdczytWiersz.Substring(7))
                         Czas = 0 'Pobieranie bazy z kolektora zresetowało czas
                     End If
-                    ProgressBar1.Value = LiczprzechodTow
+                    ProgressBar1.Value = Math.Min(LiczprzechodTow, ProgressBar1.Maximum)
                     LblRodzajTransm.Text = "Pobieranie bazy danych z kolektora " & LiczprzechodTow & " / " & IleTow
                     Application.DoEvents()
                     LiczprzechodTow += 1

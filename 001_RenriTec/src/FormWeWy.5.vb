@@ -194,6 +194,7 @@ Partial Public Class FormWeWy
                 End If
             Catch ex As Exception
                 MessageBox.Show("Wystąpił błąd podczas sprawdzania plików EDI", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                JestEdiPoprawne = False
             End Try
 
             If JestEdiPoprawne Then
@@ -282,6 +283,7 @@ Partial Public Class FormWeWy
                     Dim CzyBlad As Boolean = False
                     Dim intlicz As Integer = 0
                     Dim ZliczajDodane As Boolean = False
+                    Przerwij = False
                     ' When merging, ZliczajDodane is true only for the first document. The later
                     ' documents skip the header and reuse intlic, so their positions land in the
                     ' same device document.
@@ -337,11 +339,11 @@ Partial Public Class FormWeWy
                                 If StrOdowp.IndexOf("ERR-ADD-TRA-EX3") >= 0 Then
                                     CzyBlad = True
                                     MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & _
-                                            "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                                            "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                     Przerwij = True
                                     Exit Do
                                 End If
-                                If StrOdowp.IndexOf("BAD-ADD-ADD-EX3") >= 0 Then
+                                If StrOdowp.IndexOf("BAD-ADD-TRA-EX3") >= 0 Then
                                     CzyBlad = True
                                     MessageBox.Show("Nieprawidłowy format bazy danych.", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                     Przerwij = True
@@ -387,7 +389,7 @@ Partial Public Class FormWeWy
                                     If StrOdowp.IndexOf("ERR-ADD-DB-EX4") >= 0 Then
                                         CzyBlad = True
                                         MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & _
-                                                "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                                                "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                         Przerwij = True
                                         Exit Do
                                     End If
@@ -420,12 +422,16 @@ Partial Public Class FormWeWy
                 Catch ex As Exception
                     MessageBox.Show("Wystąpił błąd podczas wysyłania plików EDI do kolektora", "Komunikacja z kolektorem", _
                                               MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    Przerwij = True
                 End Try
-                ' The bar is filled even if the send stopped early.
+                ' The bar is filled even if the send stopped early, but success is reported only
+                ' when it did not.
                 ProgressBar1.Value = ProgressBar1.Maximum
 
-                MessageBox.Show("Wysłanie plików EDI zakończone pomyślnie", "Komunikacja z kolektorem", _
-                                              MessageBoxButtons.OK, MessageBoxIcon.Information)
+                If Not Przerwij Then
+                    MessageBox.Show("Wysłanie plików EDI zakończone pomyślnie", "Komunikacja z kolektorem", _
+                                                  MessageBoxButtons.OK, MessageBoxIcon.Information)
+                End If
             End If
         End If
 ' This is reached both by GoTo and by normal flow. It unblocks the buttons and closes the port on

@@ -128,7 +128,7 @@ Partial Public Class FormWeWy
             LblDataBazyDanychKolekt.Text = IIf(Year(DataBazyDanychKolekt) > 2000, CStr(DataBazyDanychKolekt.ToString("yyyy-MM-dd HH:mm:ss")), "---")
             LblDataSystKolektora.Text = IIf(Year(DataSystKolekt) > 2000, CStr(DataSystKolekt.ToString("yyyy-MM-dd HH:mm:ss")), "---")
 
-            If DataSystKolekt.AddMinutes(2) < Now() Or DataSystKolekt.AddMinutes(-2) > Now() Then
+            If DataSystKolekt.AddMinutes(2) < Now() OrElse DataSystKolekt.AddMinutes(-2) > Now() Then
                 If MessageBox.Show("Czas systemowy kolektora różni się od czasu w komputerze." & vbCrLf &
                        "Czy zaktualizować czas w kolektorze?", "Uwaga", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.Yes Then
                     ntfs = System.Text.Encoding.Default.GetBytes("SYS-DATE:" & Now.ToString("yyyy-MM-dd") & vbCr)
@@ -208,7 +208,7 @@ Partial Public Class FormWeWy
         'sprawdzanie transmisji kolektora i poprawności numeru seryjnego
         If StatusKolektora() Then
 
-            If CDbl(LblIleTransakcji.Text) = 0 Then
+            If LblIleTransakcji.Text = "0" Then
                 If WyswietlajKomunikaty Then MessageBox.Show("Brak dokumentów do odczytu w pamięci kolektora.", "Informacja", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
 
@@ -274,11 +274,11 @@ Partial Public Class FormWeWy
                     MessageBox.Show("Błąd otwarcia portu" & vbCrLf & ex.Message, "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End Try
             End If
-
-            OdBlokujBut()
-            LblRodzajTransm.Text = ""
-            ProgressBar1.Style = ProgressBarStyle.Blocks
         End If
+
+        OdBlokujBut()
+        LblRodzajTransm.Text = ""
+        ProgressBar1.Style = ProgressBarStyle.Blocks
     End Sub
     Public Function PrzetworzOdczyt(ByVal Tresc As String) As Boolean
         Dim OK As Boolean = True

@@ -163,8 +163,12 @@ Module Kolektor
                 Odp.Add("OK-SEND-TRA-EX3")
                 Wyslij(Odp.ToArray())
             Case "ADD-TRA-EX3", "ADD-DB-EX4"
-                File.AppendAllText(Plik("edi.txt"), Polecenie & vbLf, Encoding.UTF8)
-                Wyslij("OK-" & Nazwa)
+                If Zajete() + Polecenie.Length > Pamiec Then
+                    Wyslij("ERR-" & Nazwa)
+                Else
+                    File.AppendAllText(Plik("edi.txt"), Polecenie & vbLf, Encoding.UTF8)
+                    Wyslij("OK-" & Nazwa)
+                End If
             Case "PROGRAM"
                 Wyslij("OK-PROGRAM")
             Case "BACKLIGHT"
