@@ -44,6 +44,10 @@ Public Class TestyPelmeRexTx
         Assert.Equal(Pamieci("data.txt")(0), Kopia(0))
         Assert.Equal(Pamieci("produkty.txt").OrderBy(Function(r) r), Kopia.Skip(1).OrderBy(Function(r) r))
         Assert.EndsWith(" - Za długi kod: 59012341234570 (Za długi )", File.ReadAllLines(Dziennik).Last)
+        ' A record the full collector refuses stops the run, and the copy stays as it was.
+        Kolektor("PelmeRex ver.3.52 PJE", 300, "sn.txt", "KOL42")
+        Assert.Equal({"Bład zapisu danych w pamięci kolektora" & vbLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze"}, Uruchom().Komunikaty)
+        Assert.Equal(Kopia, File.ReadAllLines(Application.UserAppDataPath & "/Baza KOL42.txt"))
     End Sub
 
     <Fact>
@@ -64,7 +68,7 @@ Public Class TestyPelmeRexTx
     End Sub
 
     <Fact>
-    Public Sub Start_odmawia_gdy_program_juz_dziala_lub_komputer_nie_jest_transmisyjny()
+    Public Sub Start_odmawia_gdy_program_juz_dziala_kolektor_ma_nieznana_wersje_lub_komputer_nie_jest_transmisyjny()
         Ustawienia()
         Kolektor("PelmeRex ver.3.52 PJE")
         Directory.CreateDirectory(Application.StartupPath & "/Inwent")
@@ -73,6 +77,10 @@ Public Class TestyPelmeRexTx
             Assert.Single(U.Komunikaty)
             Assert.StartsWith("Upewnij się, że konfiguracja programu PC-Market jest prawidłowa", U.Komunikaty(0))
         End Using
+        Baza(Wiersz(1, "5901234123457", "Woda", 10D, 2300))
+        Kolektor("Inwentaryzator ver.3.52 PJE")
+        Assert.Equal({"Nieobsługiwana wersja oprogramowania w kolektorze"}, Uruchom().Komunikaty)
+        Assert.Empty(Pamieci("produkty.txt"))
         Ustawienia("Transmisyjny", Nothing)
         Assert.Equal({"Ten komputer nie jest skonfigurowany jako transmisyjny do kolektora."}, Uruchom().Komunikaty)
         Assert.Empty(Pamieci("data.txt"))

@@ -252,7 +252,10 @@ Public Class Form1
         Dim TypTransm As TypTransmisji = TypTransmisji.Zmiany
         ' StatusKolektora must run first. It fills the serial number, item count, database date
         ' and the Producent/JM2 flags that the record layout and the copy handling below rely on.
-        If Not StatusKolektora() Then Pozamykaj()
+        If Not StatusKolektora() Then
+            Pozamykaj()
+            Exit Sub
+        End If
         TimerUp.Start()
         Dim Asort As String
         Dim DataSerwer As Date
@@ -427,12 +430,14 @@ Public Class Form1
                 If Polaczenie Is Nothing Then
                     LblRodzajTransm.Text = ""
                     ProgressBar1.Style = ProgressBarStyle.Blocks
+                    Pozamykaj()
                     Exit Sub
                 Else
                     LblRodzajTransm.Text = ""
                     ProgressBar1.Style = ProgressBarStyle.Blocks
                 End If
             Catch Ex As Exception
+                Pozamykaj()
                 Exit Sub
             End Try
             ' The local clock is only the first value. The server time below replaces it, and on
@@ -527,6 +532,7 @@ Public Class Form1
                 Dim BuforBledy As String
                 Dim Wysłano As Boolean = True
                 Dim Zmiana As Boolean = False
+                Dim BrakPotwierdzenia As Boolean = False
                 Do Until Rekordest.EOF Or Przerwij
                     ' Concatenating " " turns a DBNull field into a string before Trim. CR and LF
                     ' are removed because CR ends a device command.
@@ -558,7 +564,7 @@ Public Class Form1
                         ' width. ADO-DB is used while the device reports no items, ADD-DB
                         ' otherwise. The local copy stores everything after the prefix, so copy
                         ' offsets are the record offsets minus 7.
-                        CalyRekord = IIf(CDbl(LblIleTowarow.Text) = 0, "ADO-DB:", "ADD-DB:") & Txt(EANTow.Replace("?", ""), DlugKod) & Txt(NazwTow, DlugNazwa) & Num(CenaDetTow, DlugCenaDet) & Num(CenaZakTow, DlugCenaZak) & Txt(StanTowTxt, DlugStan) & Txt(VATTow, DlugVAT) & Txt(JmTow2.Trim, DlugJM) & Txt(CKUTow.Trim, DlugCKU) & Num3(PrzelTow, DlugPrzelicznik) & Txt(WysylacUrzTow.Trim, DlugWysylacUrz) & Txt(DataZmianyTow.Trim, DlugDataZmiany)
+                        CalyRekord = IIf(LblIleTowarow.Text = "0", "ADO-DB:", "ADD-DB:") & Txt(EANTow.Replace("?", ""), DlugKod) & Txt(NazwTow, DlugNazwa) & Num(CenaDetTow, DlugCenaDet) & Num(CenaZakTow, DlugCenaZak) & Txt(StanTowTxt, DlugStan) & Txt(VATTow, DlugVAT) & Txt(JmTow2.Trim, DlugJM) & Txt(CKUTow.Trim, DlugCKU) & Num3(PrzelTow, DlugPrzelicznik) & Txt(WysylacUrzTow.Trim, DlugWysylacUrz) & Txt(DataZmianyTow.Trim, DlugDataZmiany)
                         ' Producent and the second unit are appended only when the device version
                         ' announced them in StatusKolektora; otherwise the record keeps the
                         ' shorter layout.
@@ -638,7 +644,7 @@ Public Class Form1
                                 ElseIf BuforBledy.IndexOf("ERR-UPD-DB") >= 0 Then
                                     Potw = True
                                     MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & _
-                                                    "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                                                    "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                     Przerwij = True
                                     Exit Do
                                 ElseIf BuforBledy.IndexOf("BAD-ADD-DB") >= 0 Then
@@ -655,6 +661,7 @@ Public Class Form1
                             ' The current record is still written below; the answer only decides
                             ' whether the loop goes on to the next one.
                             If NrWyslanego > 0 AndAlso Not Potw Then
+                                BrakPotwierdzenia = True
                                 If MessageBox.Show("Utracono połączenie z kolektorem" & vbCrLf & "Czy kontynułować wysyłanie towarów " & NrRek & " / " & Licznik & " / " & BuforBledy, "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.No Then Przerwij = True
                             End If
 
@@ -690,7 +697,7 @@ Public Class Form1
                         ElseIf BuforBledy.IndexOf("ERR-UPD-DB") >= 0 Then
                             OK = True
                             MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & _
-                                            "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                                            "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                             Przerwij = True
                             Exit Do
                         ElseIf BuforBledy.IndexOf("BAD-ADD-DB") >= 0 Then
@@ -704,12 +711,14 @@ Public Class Form1
                     Loop
 
                     If NrWyslanego > 0 AndAlso Not OK Then
+                        BrakPotwierdzenia = True
                         If MessageBox.Show("Utracono połączenie z kolektorem" & vbCrLf & "Czy kontynułować wysyłanie towarów", "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.No Then Przerwij = True
                     End If
                 End If
-                ' The copy is written even after an abort, so it holds every record sent up to
-                ' that point.
-                ZapiszBazeDoPliku(TabelaKopiiBazy, DataSerwer)
+                ' The copy takes each record before the device confirms it, so it is written only
+                ' when every record was confirmed and the run goes on to DATE-DB. Otherwise the
+                ' copy already on disk stays, and its date tells the next run whether to trust it.
+                If Not Przerwij And Not BrakPotwierdzenia Then ZapiszBazeDoPliku(TabelaKopiiBazy, DataSerwer)
 
                 Me.BringToFront()
                 Activate()
@@ -858,7 +867,7 @@ Public Class Form1
                         TabelaKopiiBazy.Rows.Add(BuforWe.Substring(7, 13), BuforWe.Substring(7))
                         Licznik = 0
                     End If
-                    ProgressBar1.Value = NumerRekordu
+                    ProgressBar1.Value = Math.Min(NumerRekordu, ProgressBar1.Maximum)
                     LblRodzajTransm.Text = "Pobieranie bazy danych z kolektora " & NumerRekordu & " / " & PorBufor
                     Application.DoEvents()
                     NumerRekordu += 1
@@ -1119,7 +1128,7 @@ Public Class Form1
             ' Offered when the device clock differs from the PC by more than 2 minutes, which
             ' includes an unreadable device time. Date and time are sent as separate commands,
             ' each followed by a 1 s pause, and no answer is read.
-            If DataKolektor.AddMinutes(2) < Now() Or DataKolektor.AddMinutes(-2) > Now() Then
+            If DataKolektor.AddMinutes(2) < Now() OrElse DataKolektor.AddMinutes(-2) > Now() Then
                 If MessageBox.Show("Czas systemowy kolektora różni się od czasu w komputerze." & vbCrLf & _
                                 "Czy zaktualizować czas w kolektorze?", "Uwaga", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then
                     Dim BuforTresc As Byte() = Encoding.Default.GetBytes("SYS-DATE:" & Now.ToString("yyyy-MM-dd") & vbCr)
