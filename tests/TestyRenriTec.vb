@@ -310,6 +310,7 @@ Public Class TestyRenriTec
         Assert.Equal("5901234123457,1" & vbCrLf, File.ReadAllText(Katalog & "nowe/PZ PZ-7 2026-12-11.txt"))
         Assert.Equal("5901234123457" & vbTab & "Woda" & vbTab & "12.30" & vbTab & "2" & vbCrLf, File.ReadAllText(Katalog & "wydruki/Fetykiety.txt"))
         Assert.Empty(Pamieci("dokumenty.txt"))
+        ' A collector that fails the status check leaves the buttons working.
         Kolektor("Inwentaryzator ver.3.52 PJE")
         Okno(Sub(F)
                  Kliknij(F, "ButOdbierz")
