@@ -18,6 +18,8 @@ Public Module Pomocnik
     Public ReadOnly KatalogEdi As String = Praca & "/edi/"
     ''' <summary>The key as the programs write it, so that Mono's registry serves one cached copy.</summary>
     Public Const Klucz As String = "SOFTWARE\\PELRIMEX\\PelmeRex - PC-Market\\"
+    ''' <summary>The box both programs show when the collector refuses a record.</summary>
+    Public Const BladZapisu As String = "Bład zapisu danych w pamięci kolektora" & vbLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze"
     Const Wszystkie As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
 
     Public Function Repo() As String

@@ -46,7 +46,7 @@ Public Class TestyPelmeRexTx
         Assert.EndsWith(" - Za długi kod: 59012341234570 (Za długi )", File.ReadAllLines(Dziennik).Last)
         ' A record the full collector refuses stops the run, and the copy stays as it was.
         Kolektor("PelmeRex ver.3.52 PJE", 300, "sn.txt", "KOL42")
-        Assert.Equal({"Bład zapisu danych w pamięci kolektora" & vbLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze"}, Uruchom().Komunikaty)
+        Assert.Equal({BladZapisu}, Uruchom().Komunikaty)
         Assert.Equal(Kopia, File.ReadAllLines(Application.UserAppDataPath & "/Baza KOL42.txt"))
     End Sub
 

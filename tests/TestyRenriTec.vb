@@ -146,7 +146,7 @@ Public Class TestyRenriTec
         ' A record the full collector refuses stops the run, and no copy holds it.
         Kolektor("PelmeRex ver.3.52 PJE", 300, "sn.txt", "KOL42")
         File.Delete(Application.UserAppDataPath & "/Baza KOL42.txt")
-        Assert.Equal({"Bład zapisu danych w pamięci kolektora" & vbLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze"}, Okno(Sub(F) Kliknij(F, "ButWyslijWszystko")).Komunikaty)
+        Assert.Equal({BladZapisu}, Okno(Sub(F) Kliknij(F, "ButWyslijWszystko")).Komunikaty)
         Assert.Single(Pamieci("produkty.txt"))
         Assert.False(File.Exists(Application.UserAppDataPath & "/Baza KOL42.txt"))
         ' A failure on the way is reported, and the buttons work again.
@@ -371,7 +371,7 @@ Public Class TestyRenriTec
         ' A position the full collector refuses is reported, and the send is not called successful.
         Kolektor("PelmeRex ver.3.52 PJE", 120)
         U = Okno(Sub(F) Kliknij(F, "ButWyslijEdi"), "pliki", {KatalogEdi & "faktura.txt"})
-        Assert.Equal({"Bład zapisu danych w pamięci kolektora" & vbLf & "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze"}, U.Komunikaty)
+        Assert.Equal({BladZapisu}, U.Komunikaty)
     End Sub
 
     <Fact>
