@@ -45,7 +45,7 @@ Partial Public Class FormWeWy
                         ' characters from index 7, and column 1 takes everything from index 7, so
                         ' column 1 always begins with column 0. A line shorter than 20 characters
                         ' throws, and the error goes to the caller.
-                        TabelaKopiiBazy.Rows.Add(OdczytWiersz.Substring(7, 13), OdczytWiersz.Substring(7))
+                        TabelaKopiiBazy.Rows.Add(OdczytWiersz.Substring(7, DlugKod), OdczytWiersz.Substring(7))
                         Czas = 0 'Pobieranie bazy z kolektora zresetowało czas
                     End If
                     ProgressBar1.Value = Math.Min(LiczprzechodTow, ProgressBar1.Maximum)
@@ -142,7 +142,7 @@ Partial Public Class FormWeWy
                 Wiersz = pliczek.ReadLine
                 ' A line shorter than 13 characters throws. Rows added before it stay in the
                 ' table.
-                TabelaKopiiBazy.Rows.Add(Wiersz.Substring(0, 13), Wiersz)
+                TabelaKopiiBazy.Rows.Add(Wiersz.Substring(0, DlugKod), Wiersz)
                 Ile += 1
                 If Ile Mod 10 = 0 Then
                     LblRodzajTransm.Text = "Odczyt kopii bazy danych kolektora " & Ile

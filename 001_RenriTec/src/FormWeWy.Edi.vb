@@ -477,7 +477,7 @@ OdblokujButony:
 
                 ' The device takes codes of at most 13 characters. Longer codes are only reported,
                 ' and their quantity is not added.
-                If Kod.Length > 13 Then
+                If Kod.Length > DlugKod Then
                     ZaDlugieKody.AppendLine(Kod & ", ilość: " & Ilosc)
                     Exit For
                 Else
@@ -490,7 +490,7 @@ OdblokujButony:
                             ' The line text is rebuilt after each addition so it always carries
                             ' the current total. The parts are the code at width 13, the quantity
                             ' at width 8, then "B".
-                            CType(PozycjeEdi(i), PozEdi).LiniaTxt = Txt(CType(PozycjeEdi(i), PozEdi).Kod, 13) & NumA(CType(PozycjeEdi(i), PozEdi).Ilosc, 8) & "B"
+                            CType(PozycjeEdi(i), PozEdi).LiniaTxt = Txt(CType(PozycjeEdi(i), PozEdi).Kod, DlugKod) & NumA(CType(PozycjeEdi(i), PozEdi).Ilosc, 8) & "B"
                             Dodano = True
                             Exit For
                         End If
@@ -501,7 +501,7 @@ OdblokujButony:
                     PozEdi = New PozEdi
                     PozEdi.Kod = Kod
                     PozEdi.Ilosc = CDec(Ilosc.Replace(",", SeparatorDziesietny).Replace(".", SeparatorDziesietny))
-                    PozEdi.LiniaTxt = Txt(Kod, 13) & NumA(PozEdi.Ilosc, 8) & "B"
+                    PozEdi.LiniaTxt = Txt(Kod, DlugKod) & NumA(PozEdi.Ilosc, 8) & "B"
                     PozycjeEdi.Add(PozEdi)
                     Exit For
                 End If

@@ -308,7 +308,7 @@ Partial Public Class FormWeWy
 
                 ' Codes longer than 13 characters are not sent, but the row still advances the
                 ' counter and the progress bar.
-                If KodEAN.Length > 13 Then
+                If KodEAN.Length > DlugKod Then
                     ZaDlugiKod(KodEAN, Nazwa)
                 Else
 

@@ -556,7 +556,7 @@ Public Class Form1
 
                     ' Codes over 13 characters are logged to Błędne_kody.txt and are neither sent
                     ' nor added to the copy.
-                    If EANTow.Length > 13 Then
+                    If EANTow.Length > DlugKod Then
                         ZaDlugiKod(EANTow, NazwTow)
                     Else
                         ' Record sent to the device: a 7-character command prefix, then
@@ -864,7 +864,7 @@ Public Class Form1
                         Kon = True
                     Else
                         ' EAN is the primary key, so a duplicate code throws here.
-                        TabelaKopiiBazy.Rows.Add(BuforWe.Substring(7, 13), BuforWe.Substring(7))
+                        TabelaKopiiBazy.Rows.Add(BuforWe.Substring(7, DlugKod), BuforWe.Substring(7))
                         Licznik = 0
                     End If
                     ProgressBar1.Value = Math.Min(NumerRekordu, ProgressBar1.Maximum)
@@ -964,7 +964,7 @@ Public Class Form1
                 Rek = PlikTransmisjBaz.ReadLine
                 ' The key is the first 13 characters, the padded code field. On a duplicate or a
                 ' short line the error is shown and the partly filled table is kept.
-                TabelaKopiiBazy.Rows.Add(Rek.Substring(0, 13), Rek)
+                TabelaKopiiBazy.Rows.Add(Rek.Substring(0, DlugKod), Rek)
                 PositionPlik += 1
                 If PositionPlik Mod 10 = 0 Then
                     LblRodzajTransm.Text = "Odczyt kopii bazy danych kolektora " & PositionPlik
