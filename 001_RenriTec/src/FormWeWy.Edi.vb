@@ -39,7 +39,7 @@ Partial Public Class FormWeWy
         BlokujBut()
         PolaczComISprawdz()
         If StatusKolektora() Then
-            Dim NumeFileEDI As String
+            Dim NazwaPlikuEDI As String
             Dim ListaEdi As New ArrayList
             Dim ListaNrEDI As New ArrayList
             Dim FileBuffer() As Byte
@@ -68,8 +68,8 @@ Partial Public Class FormWeWy
                 If ofdEDI.ShowDialog = Windows.Forms.DialogResult.OK Then
                     LblRodzajTransm.Text = "Weryfikacja plików EDI"
                     Application.DoEvents()
-                    For Each NumeFileEDI In ofdEDI.FileNames
-                        FileStream = File.Open(NumeFileEDI, FileMode.Open, FileAccess.Read, FileShare.Read)
+                    For Each NazwaPlikuEDI In ofdEDI.FileNames
+                        FileStream = File.Open(NazwaPlikuEDI, FileMode.Open, FileAccess.Read, FileShare.Read)
                         ' Each file is read in 512-byte chunks, and each chunk is decoded on its
                         ' own.
                         FileBuffer = New Byte(511) {}
@@ -132,11 +132,11 @@ Partial Public Class FormWeWy
                         ' Missing header fields are filled from the file itself: the name from the
                         ' file name, the date from the file's creation date.
                         If DokEdi.Nazwa = "" Then
-                            DokEdi.Nazwa = IO.Path.GetFileNameWithoutExtension(NumeFileEDI)
+                            DokEdi.Nazwa = IO.Path.GetFileNameWithoutExtension(NazwaPlikuEDI)
                         End If
 
                         If DokEdi.Data = "" Then
-                            DokEdi.Data = IO.File.GetCreationTime(NumeFileEDI).ToString("yyyy-MM-dd")
+                            DokEdi.Data = IO.File.GetCreationTime(NazwaPlikuEDI).ToString("yyyy-MM-dd")
                         End If
 
                         ' With no NIP, the date is compared to the creation date in both digit
@@ -145,10 +145,10 @@ Partial Public Class FormWeWy
                         If DokEdi.NIP = "" Then
                             Dim s As String
                             s = DokEdi.Data.Replace(".", "").Replace("-", "")
-                            If s = IO.File.GetCreationTime(NumeFileEDI).ToString("yyyyMMdd") Or s = IO.File.GetCreationTime(NumeFileEDI).ToString("ddMMyyyy") Then
-                                DokEdi.NIP = IO.File.GetCreationTime(NumeFileEDI).ToString("HH:mm:ss")
+                            If s = IO.File.GetCreationTime(NazwaPlikuEDI).ToString("yyyyMMdd") Or s = IO.File.GetCreationTime(NazwaPlikuEDI).ToString("ddMMyyyy") Then
+                                DokEdi.NIP = IO.File.GetCreationTime(NazwaPlikuEDI).ToString("HH:mm:ss")
                             Else
-                                DokEdi.NIP = IO.File.GetCreationTime(NumeFileEDI).ToString("yyyy-MM-dd")
+                                DokEdi.NIP = IO.File.GetCreationTime(NazwaPlikuEDI).ToString("yyyy-MM-dd")
                             End If
                         End If
 
@@ -165,7 +165,7 @@ Partial Public Class FormWeWy
                                 komunikat.Append(DaneEdi.ToString)
                             End If
                         Else
-                            komunikat.AppendLine(IO.Path.GetFileName(NumeFileEDI))
+                            komunikat.AppendLine(IO.Path.GetFileName(NazwaPlikuEDI))
                         End If
                     Next
 
@@ -280,7 +280,7 @@ Partial Public Class FormWeWy
                     Dim TrescSend As String = ""
                     Dim intlic As Integer = 1
                     Dim StrOdowp As String = ""
-                    Dim CzyBlad As Boolean = False
+                    Dim JestOdpowiedz As Boolean = False
                     Dim intlicz As Integer = 0
                     Dim ZliczajDodane As Boolean = False
                     Przerwij = False
@@ -323,28 +323,28 @@ Partial Public Class FormWeWy
 
 
                             StrOdowp = ""
-                            CzyBlad = False
+                            JestOdpowiedz = False
                             intlicz = 0
                             ' This wait is not reset when bytes arrive. It is at most 400
-                            ' iterations of a 1 ms sleep. CzyBlad = True here means some known
+                            ' iterations of a 1 ms sleep. JestOdpowiedz = True here means some known
                             ' reply (OK, ERR or BAD) was seen; False means none came in time.
                             Do While intlicz < 400
                                 Do While SerialPortCom.BytesToRead > 0
                                     StrOdowp = StrOdowp & SerialPortCom.ReadExisting
                                 Loop
                                 If StrOdowp.IndexOf("OK-ADD-TRA-EX3") >= 0 Then
-                                    CzyBlad = True
+                                    JestOdpowiedz = True
                                     Exit Do
                                 End If
                                 If StrOdowp.IndexOf("ERR-ADD-TRA-EX3") >= 0 Then
-                                    CzyBlad = True
+                                    JestOdpowiedz = True
                                     MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & _
                                             "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                     Przerwij = True
                                     Exit Do
                                 End If
                                 If StrOdowp.IndexOf("BAD-ADD-TRA-EX3") >= 0 Then
-                                    CzyBlad = True
+                                    JestOdpowiedz = True
                                     MessageBox.Show("Nieprawidłowy format bazy danych.", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                     Przerwij = True
                                     Exit Do
@@ -356,7 +356,7 @@ Partial Public Class FormWeWy
                         End If
                         ' If the header gets no reply and the user chooses to continue, this
                         ' document's positions are not sent at all.
-                        If CzyBlad = False Then
+                        If JestOdpowiedz = False Then
                             If MessageBox.Show("Utracono połączenie z kolektorem" & vbCrLf & "Czy kontynułować wysyłanie EDI " & _
                                             CStr(ProgressBar1.Value) & " / " & CStr(ProgressBar1.Maximum) & " / " & CStr(intlicz), "Błąd", _
                                             MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.No Then
@@ -376,25 +376,25 @@ Partial Public Class FormWeWy
                                 Application.DoEvents()
 
                                 StrOdowp = ""
-                                CzyBlad = False
+                                JestOdpowiedz = False
                                 intlicz = 0
                                 Do While intlicz < 400
                                     Do While SerialPortCom.BytesToRead > 0
                                         StrOdowp = StrOdowp & SerialPortCom.ReadExisting
                                     Loop
                                     If StrOdowp.IndexOf("OK-ADD-DB-EX4") >= 0 Then
-                                        CzyBlad = True
+                                        JestOdpowiedz = True
                                         Exit Do
                                     End If
                                     If StrOdowp.IndexOf("ERR-ADD-DB-EX4") >= 0 Then
-                                        CzyBlad = True
+                                        JestOdpowiedz = True
                                         MessageBox.Show("Bład zapisu danych w pamięci kolektora" & vbCrLf & _
                                                 "Może to być związane z przepełnieniem pamięci lub uszkodzeniem bazy danych w kolektorze", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                         Przerwij = True
                                         Exit Do
                                     End If
                                     If StrOdowp.IndexOf("BAD-ADD-DB-EX4") >= 0 Then
-                                        CzyBlad = True
+                                        JestOdpowiedz = True
                                         MessageBox.Show("Nieprawidłowy format bazy danych.", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                         Przerwij = True
                                         Exit Do
@@ -403,7 +403,7 @@ Partial Public Class FormWeWy
                                     intlicz = intlicz + 1
                                 Loop
 
-                                If CzyBlad = False Then
+                                If JestOdpowiedz = False Then
                                     If MessageBox.Show("Utracono połączenie z kolektorem" & vbCrLf & "Czy kontynułować wysyłanie EDI " & _
                                                     CStr(ProgressBar1.Value) & " / " & CStr(ProgressBar1.Maximum) & " / " & CStr(intlicz), "Błąd", _
                                                     MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.No Then
@@ -453,25 +453,25 @@ OdblokujButony:
     ''' </summary>
     Private Sub DodajPozycjeEdi(ByVal TrescLini As String, ByRef PozycjeEdi As ArrayList, ByRef ZaDlugieKody As StringBuilder)
 
-        Dim DziekiA() As String
-        Dim DziekiB() As String
-        Dim DziekiC As String
+        Dim Pola() As String
+        Dim KluczIWartosc() As String
+        Dim Pole As String
         Dim PozEdi As PozEdi
         Dim i As Integer
         Dim Kod As String
         Dim Ilosc As String
 
 
-        DziekiA = TrescLini.Split("}"c)
+        Pola = TrescLini.Split("}"c)
         Kod = ""
         Ilosc = ""
-        For Each DziekiC In DziekiA
-            DziekiB = DziekiC.Split("{"c)
-            If DziekiB(0).ToLower = "kod" Then
-                Kod = DziekiB(1)
+        For Each Pole In Pola
+            KluczIWartosc = Pole.Split("{"c)
+            If KluczIWartosc(0).ToLower = "kod" Then
+                Kod = KluczIWartosc(1)
             End If
-            If DziekiB(0).ToLower = "ilosc" Then
-                Ilosc = DziekiB(1)
+            If KluczIWartosc(0).ToLower = "ilosc" Then
+                Ilosc = KluczIWartosc(1)
             End If
             If Kod <> "" AndAlso Ilosc <> "" Then
 
@@ -561,13 +561,13 @@ OdblokujButony:
         Try
             Dim i As Integer = 0
             Dim j As Integer
-            Dim Charrr() As Char
-            Charrr = New Char(0) {":"c}
+            Dim Rozdzielacz() As Char
+            Rozdzielacz = New Char(0) {":"c}
             Dim Pozycja As String
             Dim DaneEDi() As String
             For Each Pozycja In Linie
                 If Pozycja <> "OK-SEND-TRA-EX3" And Pozycja <> "" Then
-                    DaneEDi = Pozycja.Split(Charrr, 2)
+                    DaneEDi = Pozycja.Split(Rozdzielacz, 2)
                     i = i + 1
                     If i <> CInt(DaneEDi(0)) Then
                         SprawdzOdczytEDI = False

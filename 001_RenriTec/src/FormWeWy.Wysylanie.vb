@@ -260,8 +260,8 @@ Partial Public Class FormWeWy
                 GoTo Pozamykaj
             End If
 
-            Dim rekordTablicyWyslanych As Integer = 0
-            Dim rekordTablicyZprodukowanych As Integer = 0
+            Dim IleDodanych As Integer = 0
+            Dim IleZaktualizowanych As Integer = 0
             Przerwij = False
 
             Try
@@ -275,8 +275,8 @@ Partial Public Class FormWeWy
             End Try
 
             'Petla glowna programu
-            Dim RRR As Integer = 0
-            Dim SSSsend As Integer = 0
+            Dim NrRek As Integer = 0
+            Dim NrWyslanego As Integer = 0
             Dim WierszWbazieAktualnie As DataRow = Nothing
             Dim WierszDoDodaniaDoBazy As Boolean = True
             Dim CzyWyslanoRekord As Boolean = False
@@ -388,13 +388,13 @@ Partial Public Class FormWeWy
 
                         Dim STATUS As String = ""
                         Dim PotwierdzenieDodaniaPowtorzenia As Boolean = False
-                        Dim ddd As Integer = 0
+                        Dim Licznik As Integer = 0
                         ' The program keeps one record in flight. Before writing a record it waits
-                        ' for the reply to the previous one; the first record (SSSsend = 0) is
+                        ' for the reply to the previous one; the first record (NrWyslanego = 0) is
                         ' written without waiting. The wait is at most 400 passes of Sleep(1), at
                         ' least 400 ms. STATUS gathers all bytes read, so a reply split across
                         ' reads is still matched.
-                        While SSSsend > 0 AndAlso ddd < 400
+                        While NrWyslanego > 0 AndAlso Licznik < 400
 
                             'Tutaj czeka na potwierdzenie z kolektora czy odebrał i zrozumiał polecenie
                             While SerialPortCom.BytesToRead > 0
@@ -402,12 +402,12 @@ Partial Public Class FormWeWy
                             End While
                             If STATUS.IndexOf("OK-ADD-DB") >= 0 Then
                                 PotwierdzenieDodaniaPowtorzenia = True
-                                rekordTablicyWyslanych += 1
+                                IleDodanych += 1
                                 Exit While
 
                             ElseIf STATUS.IndexOf("OK-UPD-DB") >= 0 Then
                                 PotwierdzenieDodaniaPowtorzenia = True
-                                rekordTablicyZprodukowanych += 1
+                                IleZaktualizowanych += 1
                                 Exit While
 
                             ElseIf STATUS.IndexOf("ERR-UPD-DB") >= 0 Then
@@ -423,17 +423,17 @@ Partial Public Class FormWeWy
                                 Exit While
                             Else
                                 Thread.Sleep(1)
-                                ddd += 1
+                                Licznik += 1
                             End If
                         End While
 
                         ' When no reply arrives the user decides whether to go on. The current
                         ' record is still written, because Przerwij only stops the loop at its
                         ' next check.
-                        If SSSsend > 0 Then
+                        If NrWyslanego > 0 Then
                             If PotwierdzenieDodaniaPowtorzenia = False Then
                                 BrakPotwierdzenia = True
-                                If MessageBox.Show("Utracono połączenie z kolektorem" & vbCrLf & "Czy kontynułować wysyłanie towarów " & RRR & " / " & ddd & " / " & STATUS, "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
+                                If MessageBox.Show("Utracono połączenie z kolektorem" & vbCrLf & "Czy kontynułować wysyłanie towarów " & NrRek & " / " & Licznik & " / " & STATUS, "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
                                     Przerwij = True
                                 End If
                             End If
@@ -441,16 +441,16 @@ Partial Public Class FormWeWy
 
                         SerialPortCom.Write(bajty, 0, bajty.Length)
                         CzyWyslanoRekord = True
-                        SSSsend += 1
+                        NrWyslanego += 1
                     End If
 
                 End If
 
                 Rs.MoveNext()
-                RRR += 1
-                ProgressBar1.Value = RRR
+                NrRek += 1
+                ProgressBar1.Value = NrRek
 
-                LblRodzajTransm.Text = IIf(TypTransm = TypTransmisji.Zmiany, "Sprawdzenie zmian i wysyłanie danych ", "Wysyłanie danych ") & RRR & " / " & ILE
+                LblRodzajTransm.Text = IIf(TypTransm = TypTransmisji.Zmiany, "Sprawdzenie zmian i wysyłanie danych ", "Wysyłanie danych ") & NrRek & " / " & ILE
                 Application.DoEvents()
 
             End While
@@ -458,10 +458,10 @@ Partial Public Class FormWeWy
             ' The reply to the last record written is still outstanding after the loop, so it is
             ' awaited here with the same 400-pass limit.
             If CzyWyslanoRekord Then
-                Dim CCC As Integer = 0
+                Dim Licznik As Integer = 0
                 Dim STATUS As String = ""
                 Dim PotwierdzenieDodaniaPowtorzenia As Boolean = False
-                While SSSsend > 0 AndAlso CCC < 400
+                While NrWyslanego > 0 AndAlso Licznik < 400
 
                     'Tutaj czeka na potwierdzenie z kolektora czy odebrał i zrozumiał polecenie
                     While SerialPortCom.BytesToRead > 0
@@ -469,12 +469,12 @@ Partial Public Class FormWeWy
                     End While
                     If STATUS.IndexOf("OK-ADD-DB") >= 0 Then
                         PotwierdzenieDodaniaPowtorzenia = True
-                        rekordTablicyWyslanych += 1
+                        IleDodanych += 1
                         Exit While
 
                     ElseIf STATUS.IndexOf("OK-UPD-DB") >= 0 Then
                         PotwierdzenieDodaniaPowtorzenia = True
-                        rekordTablicyZprodukowanych += 1
+                        IleZaktualizowanych += 1
                         Exit While
 
                     ElseIf STATUS.IndexOf("ERR-UPD-DB") >= 0 Then
@@ -490,11 +490,11 @@ Partial Public Class FormWeWy
                         Exit While
                     Else
                         Thread.Sleep(1)
-                        CCC += 1
+                        Licznik += 1
                     End If
                 End While
 
-                If SSSsend > 0 Then
+                If NrWyslanego > 0 Then
                     If PotwierdzenieDodaniaPowtorzenia = False Then
                         BrakPotwierdzenia = True
                         If MessageBox.Show("Utracono połączenie z kolektorem" & vbCrLf & "Czy kontynułować wysyłanie towarów", "Błąd", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
@@ -518,7 +518,7 @@ Partial Public Class FormWeWy
 
             ' Date, program, backlight and beep are sent only when the run was not interrupted.
             If Przerwij = False Then
-                Dim Txt As String = "."
+                Dim TekstPotw As String = "."
 
                 'Zapis daty bazy do kolektora
                 Dim status3 As String = ""
@@ -526,7 +526,7 @@ Partial Public Class FormWeWy
                 ' A Date holding Nothing is its default value, which is what the failed
                 ' server-time read leaves.
                 If DataCzasSerwera <> Nothing Then
-                    Txt = ", ale nie potwierdzono aktualizacji daty bazy danych w kolektorze."
+                    TekstPotw = ", ale nie potwierdzono aktualizacji daty bazy danych w kolektorze."
                     Dim bytes As Byte()
                     bytes = System.Text.Encoding.Default.GetBytes("DATE-DB:" & DataCzasSerwera.ToString("yyyy-MM-dd HH:mm:ss") & vbCr)
                     SerialPortCom.Write(bytes, 0, bytes.Length)
@@ -536,7 +536,7 @@ Partial Public Class FormWeWy
                             status3 &= SerialPortCom.ReadExisting()
                         End While
                         If status3.IndexOf("OK-DATE-DB") >= 0 Then
-                            Txt = ", data bazy danych w kolektorze zaktualizowana."
+                            TekstPotw = ", data bazy danych w kolektorze zaktualizowana."
                             Exit While
                         End If
                         Thread.Sleep(10)
@@ -566,7 +566,7 @@ Partial Public Class FormWeWy
                 End While
 
                 If ustawionoProgram = False Then
-                    Txt &= vbCrLf & "Brak potwierdzenia aktualizacji rodzaju programu magazynowego"
+                    TekstPotw &= vbCrLf & "Brak potwierdzenia aktualizacji rodzaju programu magazynowego"
                 End If
 
                 'Włącz światło
@@ -625,7 +625,7 @@ Partial Public Class FormWeWy
 
                 ' The counts include only records the collector confirmed with OK-ADD-DB or
                 ' OK-UPD-DB.
-                MessageBox.Show("Transmisja zakończona pomyślnie" & Txt & vbCrLf & "Liczba towarów dodanych: " & rekordTablicyWyslanych & vbCrLf & "Liczba towarów zaktualizowanych: " & rekordTablicyZprodukowanych, "Informacja", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show("Transmisja zakończona pomyślnie" & TekstPotw & vbCrLf & "Liczba towarów dodanych: " & IleDodanych & vbCrLf & "Liczba towarów zaktualizowanych: " & IleZaktualizowanych, "Informacja", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
 
             ProgressBar1.Value = 0
