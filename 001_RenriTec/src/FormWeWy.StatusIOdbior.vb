@@ -9,7 +9,7 @@ Partial Public Class FormWeWy
         Dim RecievedData As String
         Dim OK As Boolean = False
         Dim TransR As String()
-        Dim ntfs As Byte() 'tablica bajtow do wysylania komend
+        Dim BuforKomendy As Byte() 'tablica bajtow do wysylania komend
 
         Try
             If Not SerialPortCom.IsOpen Then
@@ -17,8 +17,8 @@ Partial Public Class FormWeWy
                 SerialPortCom.Open() 'otwieranie portu COM
             End If
 
-            ntfs = System.Text.Encoding.Default.GetBytes("STATUS" & vbCr) 'wypraszam kolektor w zestawie znakow Default
-            SerialPortCom.Write(ntfs, 0, ntfs.Length)
+            BuforKomendy = System.Text.Encoding.Default.GetBytes("STATUS" & vbCr) 'wypraszam kolektor w zestawie znakow Default
+            SerialPortCom.Write(BuforKomendy, 0, BuforKomendy.Length)
 
             RecievedData = ""
             For j As Integer = 0 To 999
@@ -52,7 +52,6 @@ Partial Public Class FormWeWy
             Dim Rozdzielacz(0) As Char
             Rozdzielacz(0) = ":"
             Dim TAbER As String()
-            Dim ex As Exception
             For Each Aws As String In TransR
                 Try
                     TAbER = Aws.Split(Rozdzielacz, 2)
@@ -73,7 +72,7 @@ Partial Public Class FormWeWy
                     ElseIf TAbER(0) = "System time" Then
                         GodzinaSystemowaER = TAbER(1)
                     End If
-                Catch ex
+                Catch ex As Exception
                 End Try
             Next
             If NazwaER = "" Then
@@ -91,31 +90,29 @@ Partial Public Class FormWeWy
                 Return False
             End If
 
-            If True Then
-                Dim i1 As Integer
-                Dim i2 As Integer
-                Dim i3 As Integer
-                i1 = NazwaER.IndexOf("ver.")
-                i2 = NazwaER.IndexOf("P", i1)
-                If i2 > 2 Then
-                    ProducentWbazie = True 'dane producenta sa w bazie
-                Else
-                    ProducentWbazie = False 'nie ma danych producenta w bazie
-                End If
+            Dim i1 As Integer
+            Dim i2 As Integer
+            Dim i3 As Integer
+            i1 = NazwaER.IndexOf("ver.")
+            i2 = NazwaER.IndexOf("P", i1)
+            If i2 > 2 Then
+                ProducentWbazie = True 'dane producenta sa w bazie
+            Else
+                ProducentWbazie = False 'nie ma danych producenta w bazie
+            End If
 
-                i2 = NazwaER.IndexOf("J", i1)
-                If i2 > 2 Then
-                    JM2Wbazie = True 'jest druga jednostka miary w bazie
-                Else
-                    JM2Wbazie = False 'nie ma drugiej jednostki miary w bazie
-                End If
+            i2 = NazwaER.IndexOf("J", i1)
+            If i2 > 2 Then
+                JM2Wbazie = True 'jest druga jednostka miary w bazie
+            Else
+                JM2Wbazie = False 'nie ma drugiej jednostki miary w bazie
+            End If
 
-                i3 = NazwaER.IndexOf("E", i1)
-                If i3 > 2 Then
-                    EdiObsluga = True 'obsluga edi
-                Else
-                    EdiObsluga = False
-                End If
+            i3 = NazwaER.IndexOf("E", i1)
+            If i3 > 2 Then
+                EdiObsluga = True 'obsluga edi
+            Else
+                EdiObsluga = False
             End If
 
             Date.TryParse(DataBazyDanychKoleK, DataBazyDanychKolekt)
@@ -125,17 +122,17 @@ Partial Public Class FormWeWy
             LblWolnaPamiec.Text = IIf(Licz_Wolne >= 0, Licz_Wolne, "---")
             LblIleTowarow.Text = IIf(Licz_Prog_Rekord >= 0, Licz_Prog_Rekord, "---")
             LblIleTransakcji.Text = IIf(Licz_Prog_Tran >= 0, Licz_Prog_Tran, "---")
-            LblDataBazyDanychKolekt.Text = IIf(Year(DataBazyDanychKolekt) > 2000, CStr(DataBazyDanychKolekt.ToString("yyyy-MM-dd HH:mm:ss")), "---")
-            LblDataSystKolektora.Text = IIf(Year(DataSystKolekt) > 2000, CStr(DataSystKolekt.ToString("yyyy-MM-dd HH:mm:ss")), "---")
+            LblDataBazyDanychKolekt.Text = IIf(Year(DataBazyDanychKolekt) > 2000, DataBazyDanychKolekt.ToString("yyyy-MM-dd HH:mm:ss"), "---")
+            LblDataSystKolektora.Text = IIf(Year(DataSystKolekt) > 2000, DataSystKolekt.ToString("yyyy-MM-dd HH:mm:ss"), "---")
 
             If DataSystKolekt.AddMinutes(2) < Now() OrElse DataSystKolekt.AddMinutes(-2) > Now() Then
                 If MessageBox.Show("Czas systemowy kolektora różni się od czasu w komputerze." & vbCrLf &
                        "Czy zaktualizować czas w kolektorze?", "Uwaga", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.Yes Then
-                    ntfs = System.Text.Encoding.Default.GetBytes("SYS-DATE:" & Now.ToString("yyyy-MM-dd") & vbCr)
-                    SerialPortCom.Write(ntfs, 0, ntfs.Length) 'Data
+                    BuforKomendy = System.Text.Encoding.Default.GetBytes("SYS-DATE:" & Now.ToString("yyyy-MM-dd") & vbCr)
+                    SerialPortCom.Write(BuforKomendy, 0, BuforKomendy.Length) 'Data
                     Threading.Thread.Sleep(1000)
-                    ntfs = System.Text.Encoding.Default.GetBytes("SYS-TIME:" & Now.ToString("HH:mm:ss") & vbCr)
-                    SerialPortCom.Write(ntfs, 0, ntfs.Length) 'Czas
+                    BuforKomendy = System.Text.Encoding.Default.GetBytes("SYS-TIME:" & Now.ToString("HH:mm:ss") & vbCr)
+                    SerialPortCom.Write(BuforKomendy, 0, BuforKomendy.Length) 'Czas
                     Threading.Thread.Sleep(1000)
                 End If
             End If
@@ -224,9 +221,9 @@ Partial Public Class FormWeWy
                     LblRodzajTransm.Text = "Odbieranie danych - transmisja w toku"
                     ProgressBar1.Style = ProgressBarStyle.Marquee
 
-                    Dim ntfs As Byte() 'tablica bajtow do wysylania komend
-                    ntfs = System.Text.Encoding.Default.GetBytes("SEND-TRA" & vbCr) 'wypraszam Tran w zestawie znakow Default
-                    SerialPortCom.Write(ntfs, 0, ntfs.Length)
+                    Dim BuforKomendy As Byte() 'tablica bajtow do wysylania komend
+                    BuforKomendy = System.Text.Encoding.Default.GetBytes("SEND-TRA" & vbCr) 'wypraszam Tran w zestawie znakow Default
+                    SerialPortCom.Write(BuforKomendy, 0, BuforKomendy.Length)
                     Dim RecievedData As String = ""
                     Dim i1 As Integer
                     Dim IsOK As Boolean = False
