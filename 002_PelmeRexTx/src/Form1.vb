@@ -203,10 +203,10 @@ Public Class Form1
             klSrejestr = Registry.CurrentUser.OpenSubKey("SOFTWARE\\PELRIMEX\\" & NazwaApl & "\\Asortymenty", False)
             If klSrejestr Is Nothing Then Throw New Exception("Brak informacji o asortymentach")
             Dim AsoWhere As String = " Nazwa = "
-            For Each Ewyr As String In klSrejestr.GetValueNames
+            For Each NazwaGrupy As String In klSrejestr.GetValueNames
                 ' Only values stored as the text "True" count as ticked.
-                If klSrejestr.GetValue(Ewyr, "") = "True" Then
-                    Asortymenty += AsoWhere & "'" & Ewyr.ToString.Replace("'", "''") & "'"
+                If klSrejestr.GetValue(NazwaGrupy, "") = "True" Then
+                    Asortymenty += AsoWhere & "'" & NazwaGrupy.Replace("'", "''") & "'"
                     AsoWhere = " OR Nazwa = "
                 End If
             Next
@@ -500,8 +500,8 @@ Public Class Form1
                 MessageBox.Show("Brak danych do wysłania", "Informacja", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Pozamykaj()
             Else
-                Dim IleUp As Integer = 0
-                Dim Wyslane As Integer = 0
+                Dim IleDodanych As Integer = 0
+                Dim IleZaktualizowanych As Integer = 0
                 Przerwij = False
                 Try
                     If Not SerialPortCom.IsOpen Then
@@ -521,16 +521,16 @@ Public Class Form1
                 Dim StanTow As Decimal
                 Dim StanTowTxt As String
                 Dim VATTow As String
-                Dim JmTow As String
+                Dim JmTow2 As String
                 Dim CKUTow As String
                 Dim PrzelTow As Decimal
-                Dim JmTow2 As String
+                Dim JmTow As String
                 Dim WysylacUrzTow As String
                 Dim DataZmianyTow As String
-                Dim Las As DataRow = Nothing
+                Dim WierszKopii As DataRow = Nothing
                 Dim CalyRekord As String
                 Dim BuforBledy As String
-                Dim Wysłano As Boolean = True
+                Dim DoWyslania As Boolean = True
                 Dim Zmiana As Boolean = False
                 Dim BrakPotwierdzenia As Boolean = False
                 Do Until Rekordest.EOF Or Przerwij
@@ -546,13 +546,13 @@ Public Class Form1
                     ' is sent as " ---".
                     If StanTowTxt.Length > DlugStan Then StanTowTxt = " ---"
                     VATTow = Rekordest.Fields("VAT").Value & " "
-                    JmTow2 = Rekordest.Fields("JM").Value & " "
+                    JmTow = Rekordest.Fields("JM").Value & " "
                     CKUTow = Rekordest.Fields("CKU").Value & " "
                     PrzelTow = CDec(Rekordest.Fields("Przelicznik").Value)
                     WysylacUrzTow = Rekordest.Fields("WysylacUrz").Value & " "
                     DataZmianyTow = Rekordest.Fields("DataZmiany").Value & " "
                     ProducTow = Rekordest.Fields("Producent").Value & " "
-                    JmTow = Rekordest.Fields("JednostkaPrzelicz").Value & " "
+                    JmTow2 = Rekordest.Fields("JednostkaPrzelicz").Value & " "
 
                     ' Codes over 13 characters are logged to Błędne_kody.txt and are neither sent
                     ' nor added to the copy.
@@ -564,25 +564,25 @@ Public Class Form1
                         ' width. ADO-DB is used while the device reports no items, ADD-DB
                         ' otherwise. The local copy stores everything after the prefix, so copy
                         ' offsets are the record offsets minus 7.
-                        CalyRekord = IIf(LblIleTowarow.Text = "0", "ADO-DB:", "ADD-DB:") & Txt(EANTow.Replace("?", ""), DlugKod) & Txt(NazwTow, DlugNazwa) & Num(CenaDetTow, DlugCenaDet) & Num(CenaZakTow, DlugCenaZak) & Txt(StanTowTxt, DlugStan) & Txt(VATTow, DlugVAT) & Txt(JmTow2.Trim, DlugJM) & Txt(CKUTow.Trim, DlugCKU) & Num3(PrzelTow, DlugPrzelicznik) & Txt(WysylacUrzTow.Trim, DlugWysylacUrz) & Txt(DataZmianyTow.Trim, DlugDataZmiany)
+                        CalyRekord = IIf(LblIleTowarow.Text = "0", "ADO-DB:", "ADD-DB:") & Txt(EANTow.Replace("?", ""), DlugKod) & Txt(NazwTow, DlugNazwa) & Num(CenaDetTow, DlugCenaDet) & Num(CenaZakTow, DlugCenaZak) & Txt(StanTowTxt, DlugStan) & Txt(VATTow, DlugVAT) & Txt(JmTow.Trim, DlugJM) & Txt(CKUTow.Trim, DlugCKU) & Num3(PrzelTow, DlugPrzelicznik) & Txt(WysylacUrzTow.Trim, DlugWysylacUrz) & Txt(DataZmianyTow.Trim, DlugDataZmiany)
                         ' Producent and the second unit are appended only when the device version
                         ' announced them in StatusKolektora; otherwise the record keeps the
                         ' shorter layout.
                         If ProducentWbazie Then CalyRekord += Txt(ProducTow, DlugProducent)
-                        If JM2Wbazie Then CalyRekord += Txt(JmTow, DlugJM2)
-                        Wysłano = True
+                        If JM2Wbazie Then CalyRekord += Txt(JmTow2, DlugJM2)
+                        DoWyslania = True
                         ' Copy rows are keyed by the record's 13-character code field, as the copy
                         ' readers key them. A code not yet in the copy is added and always sent.
-                        Las = TabelaKopiiBazy.Rows.Find(CalyRekord.Substring(7, DlugKod))
+                        WierszKopii = TabelaKopiiBazy.Rows.Find(CalyRekord.Substring(7, DlugKod))
                         'Sprawdzenie zmian w towarze
-                        If Las Is Nothing Then
+                        If WierszKopii Is Nothing Then
                             TabelaKopiiBazy.Rows.Add(CalyRekord.Substring(7, DlugKod), CalyRekord.Substring(7))
                         Else
                             ' Whole records are compared, so any change in any field, stock
                             ' included, sends the item again.
                             If SyncWszystZmiany Then
-                                If (Las(1) = CalyRekord.Substring(7)) Then
-                                    Wysłano = False
+                                If (WierszKopii(1) = CalyRekord.Substring(7)) Then
+                                    DoWyslania = False
                                 End If
                             ElseIf SyncZmianyPozaStanem Then
                                 ' Compares name, retail and purchase price (80+8+8 = 96 chars from
@@ -593,8 +593,8 @@ Public Class Form1
                                 Dim DlugCalyRekord As Integer = DlugNazwa + DlugCenaDet + DlugCenaZak
                                 Dim PozycjaStart2 As Integer = DlugKod + DlugCalyRekord + DlugStan
                                 Dim DlugCalyRekord2 As Integer = DlugVAT + DlugJM + DlugCKU + DlugPrzelicznik
-                                If (Las(1).ToString.Substring(DlugKod, DlugCalyRekord) = CalyRekord.Substring(7 + DlugKod, DlugCalyRekord)) And (Las(1).ToString.Substring(PozycjaStart2, DlugCalyRekord2) = CalyRekord.Substring(7 + PozycjaStart2, DlugCalyRekord2)) Then
-                                    Wysłano = False 'Zmieniło się tylko Stan
+                                If (WierszKopii(1).ToString.Substring(DlugKod, DlugCalyRekord) = CalyRekord.Substring(7 + DlugKod, DlugCalyRekord)) And (WierszKopii(1).ToString.Substring(PozycjaStart2, DlugCalyRekord2) = CalyRekord.Substring(7 + PozycjaStart2, DlugCalyRekord2)) Then
+                                    DoWyslania = False 'Zmieniło się tylko Stan
                                 End If
                             Else
                                 ' Label-relevant mode: compares name and retail price (80+8 = 88
@@ -604,20 +604,20 @@ Public Class Form1
                                 Dim DlugCalyRekord As Integer = DlugNazwa + DlugCenaDet
                                 Dim PozycjaStart2 As Integer = DlugKod + DlugCalyRekord + DlugCenaZak + DlugStan
                                 Dim DlugCalyRekord2 As Integer = DlugVAT + DlugJM + DlugCKU + DlugPrzelicznik
-                                If (Las(1).ToString.Substring(DlugKod, DlugCalyRekord) = CalyRekord.Substring(7 + DlugKod, DlugCalyRekord)) And (Las(1).ToString.Substring(PozycjaStart2, DlugCalyRekord2) = CalyRekord.Substring(7 + PozycjaStart2, DlugCalyRekord2)) Then
-                                    Wysłano = False
+                                If (WierszKopii(1).ToString.Substring(DlugKod, DlugCalyRekord) = CalyRekord.Substring(7 + DlugKod, DlugCalyRekord)) And (WierszKopii(1).ToString.Substring(PozycjaStart2, DlugCalyRekord2) = CalyRekord.Substring(7 + PozycjaStart2, DlugCalyRekord2)) Then
+                                    DoWyslania = False
                                 End If
                             End If
-                            If Wysłano Then
+                            If DoWyslania Then
                                 ' The copy is updated only when the item is sent, so it keeps
                                 ' matching what the device holds.
-                                TabelaKopiiBazy.Rows(TabelaKopiiBazy.Rows.IndexOf(Las))(1) = CalyRekord.Substring(7)
+                                TabelaKopiiBazy.Rows(TabelaKopiiBazy.Rows.IndexOf(WierszKopii))(1) = CalyRekord.Substring(7)
                             End If
                         End If
                         ' CR terminates each device command. It is added after the copy is stored,
                         ' so copy lines carry no terminator.
                         CalyRekord = CalyRekord & Chr(13)
-                        If Wysłano Then
+                        If DoWyslania Then
                             Dim Bufor As Byte() = Encoding.Default.GetBytes(CalyRekord)
                             BuforBledy = ""
                             Dim Potw As Boolean = False
@@ -635,11 +635,11 @@ Public Class Form1
                                 ' one. ERR-UPD-DB and BAD-ADD-DB stop the transmission.
                                 If BuforBledy.IndexOf("OK-ADD-DB") >= 0 Then
                                     Potw = True
-                                    IleUp += 1
+                                    IleDodanych += 1
                                     Exit Do
                                 ElseIf BuforBledy.IndexOf("OK-UPD-DB") >= 0 Then
                                     Potw = True
-                                    Wyslane += 1
+                                    IleZaktualizowanych += 1
                                     Exit Do
                                 ElseIf BuforBledy.IndexOf("ERR-UPD-DB") >= 0 Then
                                     Potw = True
@@ -688,11 +688,11 @@ Public Class Form1
                         Loop
                         If BuforBledy.IndexOf("OK-ADD-DB") >= 0 Then
                             OK = True
-                            IleUp += 1
+                            IleDodanych += 1
                             Exit Do
                         ElseIf BuforBledy.IndexOf("OK-UPD-DB") >= 0 Then
                             OK = True
-                            Wyslane += 1
+                            IleZaktualizowanych += 1
                             Exit Do
                         ElseIf BuforBledy.IndexOf("ERR-UPD-DB") >= 0 Then
                             OK = True
@@ -800,8 +800,8 @@ Public Class Form1
                         Loop
                     End If
                     MessageBox.Show("Transmisja zakończona pomyślnie" & TekstPotw & vbCrLf & _
-                    "Liczba towarów dodanych: " & IleUp & vbCrLf & _
-                    "Liczba towarów zaktualizowanych: " & Wyslane, "Informacja", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    "Liczba towarów dodanych: " & IleDodanych & vbCrLf & _
+                    "Liczba towarów zaktualizowanych: " & IleZaktualizowanych, "Informacja", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
                 ProgressBar1.Value = 0
                 LblRodzajTransm.Text = ""
@@ -840,13 +840,13 @@ Public Class Form1
             ProgressBar1.Style = ProgressBarStyle.Marquee
             Application.DoEvents()
             Dim NumerRekordu As Integer = 0
-            Dim PorBufor As Integer = 0
+            Dim IleTow As Integer = 0
             Try
-                PorBufor = CInt(LblIleTowarow.Text)
+                IleTow = CInt(LblIleTowarow.Text)
             Catch
             End Try
-            If PorBufor > 0 Then
-                ProgressBar1.Maximum = PorBufor
+            If IleTow > 0 Then
+                ProgressBar1.Maximum = IleTow
                 ProgressBar1.Style = ProgressBarStyle.Blocks
             End If
             Dim BuforZapytanie As Byte() = Encoding.Default.GetBytes("SEND-DB" & vbCr)
@@ -868,15 +868,15 @@ Public Class Form1
                         Licznik = 0
                     End If
                     ProgressBar1.Value = Math.Min(NumerRekordu, ProgressBar1.Maximum)
-                    LblRodzajTransm.Text = "Pobieranie bazy danych z kolektora " & NumerRekordu & " / " & PorBufor
+                    LblRodzajTransm.Text = "Pobieranie bazy danych z kolektora " & NumerRekordu & " / " & IleTow
                     Application.DoEvents()
                     NumerRekordu += 1
                 Loop
                 Thread.Sleep(1)
                 Licznik += 1
             Loop
-            ProgressBar1.Value = PorBufor
-            LblRodzajTransm.Text = "Pobieranie bazy danych z kolektora " & PorBufor & " / " & PorBufor
+            ProgressBar1.Value = IleTow
+            LblRodzajTransm.Text = "Pobieranie bazy danych z kolektora " & IleTow & " / " & IleTow
             Application.DoEvents()
             ' Receiving no data at all leaves the table empty, and every item is then sent as new.
             ' Data without the closing OK-SEND-DB is treated as a lost connection.
@@ -902,7 +902,7 @@ Public Class Form1
             Exit Sub
         End Try
         Try
-            Dim PorBufor As Integer = 0
+            Dim NumerRekordu As Integer = 0
             Dim Il As Integer = TabelaKopiiBazy.Rows.Count
             ProgressBar1.Maximum = Il
             ProgressBar1.Style = ProgressBarStyle.Blocks
@@ -913,10 +913,10 @@ Public Class Form1
             For Each rekord As DataRow In TabelaKopiiBazy.Rows
                 Dim BuforTresc1 As Byte() = Encoding.UTF8.GetBytes(rekord(1).ToString & vbCrLf)
                 PlikTransmisjBaz.Write(BuforTresc1, 0, BuforTresc1.Length)
-                PorBufor += 1
-                If PorBufor Mod 10 = 0 Then
-                    ProgressBar1.Value = PorBufor
-                    LblRodzajTransm.Text = "Zapis kopii bazy danych z kolektora na dysk " & PorBufor & " / " & Il
+                NumerRekordu += 1
+                If NumerRekordu Mod 10 = 0 Then
+                    ProgressBar1.Value = NumerRekordu
+                    LblRodzajTransm.Text = "Zapis kopii bazy danych z kolektora na dysk " & NumerRekordu & " / " & Il
                     Application.DoEvents()
                 End If
             Next
@@ -1060,9 +1060,9 @@ Public Class Form1
             Dim IleTrans As Integer = -1
             Dim WolnaPamiec As Integer = -1
             Dim DataKolektor As Date = Nothing
-            Dim DataKolektorPrzod As String = ""
-            Dim DataKolektorTyl As String = ""
-            Dim CzasKolektorPrzod As String = ""
+            Dim DataBazyKolektora As String = ""
+            Dim DataSystKolektora As String = ""
+            Dim CzasSystKolektora As String = ""
             Dim Separator() As Char = {":"c}
 
             Dim SplType() As String
@@ -1082,11 +1082,11 @@ Public Class Form1
                     ElseIf SplType(0) = "Free mem." Then
                         WolnaPamiec = CInt(SplType(1))
                     ElseIf SplType(0) = "Date DB" Then
-                        DataKolektorPrzod = SplType(1)
+                        DataBazyKolektora = SplType(1)
                     ElseIf SplType(0) = "System date" Then
-                        DataKolektorTyl = SplType(1)
+                        DataSystKolektora = SplType(1)
                     ElseIf SplType(0) = "System time" Then
-                        CzasKolektorPrzod = SplType(1)
+                        CzasSystKolektora = SplType(1)
                     End If
                 Catch ex As Exception
                 End Try
@@ -1116,8 +1116,8 @@ Public Class Form1
 
             ' TryParse leaves Date.MinValue when the text is missing or unreadable, and the labels
             ' then show "---".
-            Date.TryParse(DataKolektorPrzod, DataBazyDanychKolekt)
-            Date.TryParse(DataKolektorTyl & " " & CzasKolektorPrzod, DataKolektor)
+            Date.TryParse(DataBazyKolektora, DataBazyDanychKolekt)
+            Date.TryParse(DataSystKolektora & " " & CzasSystKolektora, DataKolektor)
 
             LblNumerSeryjny.Text = NrSeryj
             LblWolnaPamiec.Text = IIf(WolnaPamiec >= 0, WolnaPamiec, "---")
