@@ -449,20 +449,18 @@ Public Class Form1
                 ' A separate connection is used for GETDATE. If DajPolaczenie returns Nothing,
                 ' Execute throws and the catch leaves DataSerwer as Nothing.
                 Polaczenie1 = DajPolaczenie()
-                DataSerwer = CType(Polaczenie1.Execute("SELECT GETDATE() AS DataCzasSerwera").Fields(0).Value, Date)
+                DataSerwer = Polaczenie1.Execute("SELECT GETDATE() AS DataCzasSerwera").Fields(0).Value
                 Polaczenie1.Close()
             Catch Ex As Exception
                 DataSerwer = Nothing
             End Try
 
-            ' 3 and 1 are adOpenStatic and adLockReadOnly.
-            Rekordest.Open(Zapyt1, Polaczenie, 3, 1)
-            Dim IleRek As Integer = CInt(Rekordest.Fields(0).Value)
+            Rekordest.Open(Zapyt1, Polaczenie, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
+            Dim IleRek As Integer = Rekordest.Fields(0).Value
             Rekordest.Close()
             Application.DoEvents()
             ' This is only a warning; the user may go on past the estimated device capacity.
-            Dim Limit As Boolean = SprawdzIlosc(IleRek)
-            If Limit Then
+            If SprawdzIlosc(IleRek) Then
                 If MessageBox.Show("Wybrana konfiguracja może doprowadzić do przepełnienia pamięci kolektora." & vbCrLf & _
                                     "Czy chcesz kontynuować", "Uwaga", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.No Then
                     Pozamykaj()
@@ -495,7 +493,7 @@ Public Class Form1
             ProgressBar1.Style = ProgressBarStyle.Blocks
             ProgressBar1.Maximum = IleRek
             Application.DoEvents()
-            Rekordest.Open(BazSel, Polaczenie, 3, 1)
+            Rekordest.Open(BazSel, Polaczenie, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
             If Rekordest.EOF Then
                 MessageBox.Show("Brak danych do wysłania", "Informacja", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Pozamykaj()
@@ -538,9 +536,9 @@ Public Class Form1
                     ' are removed because CR ends a device command.
                     EANTow = Trim(Rekordest.Fields("Kod").Value & " ").Replace(vbCr, "").Replace(vbLf, "")
                     NazwTow = Rekordest.Fields("Nazwa").Value & " "
-                    CenaDetTow = CDec(Rekordest.Fields("CenaDet").Value)
-                    CenaZakTow = CDec(Rekordest.Fields("CenaZak").Value)
-                    StanTow = CDec(Rekordest.Fields("Stan").Value)
+                    CenaDetTow = Rekordest.Fields("CenaDet").Value
+                    CenaZakTow = Rekordest.Fields("CenaZak").Value
+                    StanTow = Rekordest.Fields("Stan").Value
                     StanTowTxt = Num3(StanTow)
                     ' Stock that does not fit in 10 characters, e.g. 1234567.000 (11 characters),
                     ' is sent as " ---".
@@ -548,7 +546,7 @@ Public Class Form1
                     VATTow = Rekordest.Fields("VAT").Value & " "
                     JmTow = Rekordest.Fields("JM").Value & " "
                     CKUTow = Rekordest.Fields("CKU").Value & " "
-                    PrzelTow = CDec(Rekordest.Fields("Przelicznik").Value)
+                    PrzelTow = Rekordest.Fields("Przelicznik").Value
                     WysylacUrzTow = Rekordest.Fields("WysylacUrz").Value & " "
                     DataZmianyTow = Rekordest.Fields("DataZmiany").Value & " "
                     ProducTow = Rekordest.Fields("Producent").Value & " "
@@ -767,7 +765,7 @@ Public Class Form1
                     Loop
 
                     Dim OK As Boolean = False
-                    Dim BuforDlugieBips As Byte() = Encoding.Default.GetBytes("BEEP:" & "201052088405" & vbCr)
+                    Dim BuforDlugieBips As Byte() = Encoding.Default.GetBytes("BEEP:201052088405" & vbCr)
                     SerialPortCom.Write(BuforDlugieBips, 0, BuforDlugieBips.Length)
                     Do While LicznikPotw < 100
                         Do While SerialPortCom.BytesToRead > 0
@@ -842,7 +840,7 @@ Public Class Form1
             Dim NumerRekordu As Integer = 0
             Dim IleTow As Integer = 0
             Try
-                IleTow = CInt(LblIleTowarow.Text)
+                IleTow = LblIleTowarow.Text
             Catch
             End Try
             If IleTow > 0 Then
