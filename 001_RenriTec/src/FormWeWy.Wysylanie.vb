@@ -637,15 +637,8 @@ Partial Public Class FormWeWy
 
             End Try
 
-            Try
-                Conn.Close()
-            Catch ex As Exception
-
-            End Try
-
         Catch ex As Exception
             MessageBox.Show("Wystąpił błąd podczas wysyłania danych z bazy do kolektora" & vbCrLf & "(" & ex.Message & ")", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            GoTo Pozamykaj
         End Try
 
 Pozamykaj:
